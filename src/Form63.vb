@@ -211,19 +211,19 @@ Public Class Form63
         For SUT = 1 To st.Length
             ' Þ and Ý only switch m on and off. They draw nothing and take no width. m matters
             ' only inside fraction denominators.
-            If Left(st, 1) = "Þ" Then
+            If Strings.Left(st, 1) = "Þ" Then
                 m = True
             Else
 
-                If Left(st, 1) = "Ý" Then
+                If Strings.Left(st, 1) = "Ý" Then
                     m = False
                 Else
-                    If Left(st, 1) >= "a" And Left(st, SUT) < "{" Then
-                        g.DrawString(Left(st, 1), fonttype3, Brushes.Black, xx + r, yy - 6 + 2)
+                    If Strings.Left(st, 1) >= "a" And Strings.Left(st, SUT) < "{" Then
+                        g.DrawString(Strings.Left(st, 1), fonttype3, Brushes.Black, xx + r, yy - 6 + 2)
 
                         ' m and w advance 22 px and other letters 15. Every letter counts one
                         ' unit.
-                        If Left(st, 1) = "m" Or Left(st, 1) = "w" Then
+                        If Strings.Left(st, 1) = "m" Or Strings.Left(st, 1) = "w" Then
                             r = r + 22
                         Else
                             r = r + 15
@@ -232,7 +232,7 @@ Public Class Form63
                     Else
                         ' ~ draws a small 3 and ^ a small 2 in fonttype2 at the top of the line. Ò
                         ' and Ó draw the same digits 12 px higher.
-                        If Left(st, 1) = "~" Then
+                        If Strings.Left(st, 1) = "~" Then
                             g.DrawString("3", fonttype2, Brushes.Black, xx + r + 3, yy)
                             r = r + 12
                             r13asai = r13asai + 1
@@ -242,7 +242,7 @@ Public Class Form63
                             ' spans both rows of a fraction. The buffer is cleared to white and
                             ' drawn opaque, so the whole 50×200 box covers anything already drawn
                             ' beneath it.
-                            If Left(st, 1) = "Í" Then
+                            If Strings.Left(st, 1) = "Í" Then
                                 '(  ( ) { }分数対応
                                 kakkog.FillRectangle(Brushes.White, 0, 0, 50, 100)
                                 kakkog.DrawString("(", fonttype1, Brushes.Black, -7, 0)
@@ -251,7 +251,7 @@ Public Class Form63
                                 r = r + 11
                                 r13asai = r13asai + 1
                             Else
-                                If Left(st, 1) = "Ì" Then
+                                If Strings.Left(st, 1) = "Ì" Then
                                     '(  ( ) { }分数対応
                                     kakkog.FillRectangle(Brushes.White, 0, 0, 50, 100)
                                     kakkog.DrawString(")", fonttype1, Brushes.Black, -4, 0)
@@ -262,7 +262,7 @@ Public Class Form63
                                     r = r + 14 - 5 + 3
                                     r13asai = r13asai + 1
                                 Else
-                                    If Left(st, 1) = "Ú" Then
+                                    If Strings.Left(st, 1) = "Ú" Then
                                         '(  ( ) { }分数対応
                                         kakkog.FillRectangle(Brushes.White, 0, 0, 50, 100)
                                         kakkog.DrawString("{", fonttype1, Brushes.Black, -7, 0)
@@ -270,7 +270,7 @@ Public Class Form63
                                         r = r + 11
                                         r13asai = r13asai + 1
                                     Else
-                                        If Left(st, 1) = "Ù" Then
+                                        If Strings.Left(st, 1) = "Ù" Then
                                             '(  ( ) { }分数対応
                                             kakkog.FillRectangle(Brushes.White, 0, 0, 50, 100)
                                             kakkog.DrawString("}", fonttype1, Brushes.Black, -4, 0)
@@ -278,7 +278,7 @@ Public Class Form63
                                             r = r + 14 - 5 + 3
                                             r13asai = r13asai + 1
                                         Else
-                                            If Left(st, 1) = "&" Then
+                                            If Strings.Left(st, 1) = "&" Then
                                                 ' A root is written as &contents&. The opening & is
                                                 ' dropped here and three spaces are appended so the
                                                 ' string cannot run short. If the closing & is
@@ -287,7 +287,7 @@ Public Class Form63
                                                 st = st.Remove(0, 1) + "   "
 
                                                 r2 = st.IndexOf("&") '閉じ括弧までの長さ大な
-                                                rstr1 = Left(st, r2)
+                                                rstr1 = Strings.Left(st, r2)
 
 
                                                 rstr2 = ""
@@ -318,11 +318,11 @@ Public Class Form63
                                                 ' @...@ draws the enclosed run as one string,
                                                 ' without reading markers inside it, at 16 px and
                                                 ' one unit per character.
-                                                If Left(st, 1) = "@" Then
+                                                If Strings.Left(st, 1) = "@" Then
                                                     st = st.Remove(0, 1) + "   "
 
                                                     r2 = st.IndexOf("@") '閉じ括弧までの長さ大な
-                                                    rstr1 = Left(st, r2)
+                                                    rstr1 = Strings.Left(st, r2)
 
 
                                                     rstr2 = ""
@@ -337,11 +337,11 @@ Public Class Form63
                                                 Else
                                                     ' ¢...¢ draws the run like @ and adds an arc 24×10
                                                     ' px sweeping 170° from 185°, the upper half.
-                                                    If Left(st, 1) = "¢" Then
+                                                    If Strings.Left(st, 1) = "¢" Then
                                                         st = st.Remove(0, 1) + "   "
 
                                                         r2 = st.IndexOf("¢") '閉じ括弧までの長さ大な
-                                                        rstr1 = Left(st, r2)
+                                                        rstr1 = Strings.Left(st, r2)
 
                                                         rstr2 = ""
                                                         For r4 = 1 To rstr1.Length + 2
@@ -357,29 +357,29 @@ Public Class Form63
                                                     Else
                                                         ' Æ is drawn as ± by stacking + over a - placed 10
                                                         ' px lower, and it advances 17 px.
-                                                        If Left(st, 1) = "Æ" Then
+                                                        If Strings.Left(st, 1) = "Æ" Then
                                                             g.DrawString("+", fonttype1, Brushes.Black, xx + r + 3, yy - 2)
                                                             g.DrawString("-", fonttype1, Brushes.Black, xx + r + 3, yy + 8)
                                                             r = r + 17
                                                             r13asai = r13asai + 1
                                                         Else
-                                                            If Left(st, 1) = "^" Then
+                                                            If Strings.Left(st, 1) = "^" Then
                                                                 g.DrawString("2", fonttype2, Brushes.Black, xx + r + 3, yy)
                                                                 r = r + 12
                                                                 r13asai = r13asai + 1
                                                             Else
-                                                                If Left(st, 1) = "Ò" Then
+                                                                If Strings.Left(st, 1) = "Ò" Then
                                                                     g.DrawString("2", fonttype2, Brushes.Black, xx + r + 3, yy - 12)
                                                                     r = r + 12
                                                                     r13asai = r13asai + 1
                                                                 Else
-                                                                    If Left(st, 1) = "Ó" Then
+                                                                    If Strings.Left(st, 1) = "Ó" Then
                                                                         g.DrawString("3", fonttype2, Brushes.Black, xx + r + 3, yy - 12)
                                                                         r = r + 12
                                                                         r13asai = r13asai + 1
                                                                     Else
                                                                         ''分数 一時的作成
-                                                                        If Left(st, 1) = "#" Then
+                                                                        If Strings.Left(st, 1) = "#" Then
                                                                             ''2/3の分数を作る
                                                                             st = st.Remove(0, 1) + "  "
                                                                             ' A fraction is written as #numerator/denominator#,
@@ -388,14 +388,14 @@ Public Class Form63
                                                                             ' contain one. A missing / or a missing closing #
                                                                             ' makes Left fail on -1.
                                                                             r2 = st.IndexOf("/")
-                                                                            rstr1 = Left(st, r2)    ''分子
+                                                                            rstr1 = Strings.Left(st, r2)    ''分子
                                                                             ' This drops the numerator and the /, keeping the
                                                                             ' denominator and the closing # at the front. The
                                                                             ' long padding keeps the string longer than the
                                                                             ' passes still to run.
                                                                             st = st.Remove(0, r2 + 1) + "                   　  " ''分数が作る後ろに(スラブを消す。
                                                                             r2 = st.IndexOf("#")
-                                                                            rstr2 = Left(st, r2)    '分母  と決める
+                                                                            rstr2 = Strings.Left(st, r2)    '分母  と決める
                                                                             st = st.Remove(0, r2) + "                    　 "
 
                                                                             r = r + 2
@@ -629,19 +629,19 @@ Public Class Form63
                                                                         Else
                                                                             ''分数の終わり
                                                                             ''分数以外   終わり
-                                                                            g.DrawString(Left(st, 1), fonttype1, Brushes.Black, xx + r, yy)
+                                                                            g.DrawString(Strings.Left(st, 1), fonttype1, Brushes.Black, xx + r, yy)
                                                                             ' Width comes from the Shift_JIS byte count. One
                                                                             ' byte means half width: 14 px and one unit. Two
                                                                             ' bytes means full width: 28 px and two units. ° is
                                                                             ' two bytes but advances only 12 px, while still
                                                                             ' counting two units.
-                                                                            If Left(st, 1).Length = LenB(Left(st, 1)) Then
+                                                                            If Strings.Left(st, 1).Length = LenB(Strings.Left(st, 1)) Then
                                                                                 ''半分文字ルーチン
                                                                                 r = r + 14
                                                                                 r13asai = r13asai + 1
                                                                             Else
                                                                                 ''全文字ルーチン
-                                                                                If Left(st, 1) = "°" Then
+                                                                                If Strings.Left(st, 1) = "°" Then
                                                                                     r = r + 12
                                                                                 Else
                                                                                     r = r + 28
@@ -728,32 +728,32 @@ Public Class Form63
         ' Same loop rule as gyou2: the bound is fixed at the original length and one character
         ' goes per pass.
         For SUT = 1 To st.Length
-            If Left(st, 1) = "Þ" Then
+            If Strings.Left(st, 1) = "Þ" Then
                 m = True
             Else
-                If Left(st, 1) = "Ý" Then
+                If Strings.Left(st, 1) = "Ý" Then
                     m = False
                 Else
-                    If Left(st, 1) >= "a" And Left(st, SUT) < "{" Then
-                        g.DrawString(Left(st, 1), kurikositaeisu, Brushes.Black, xx + r, yy - 6 + memoriueue)
-                        If Left(st, 1) = "m" Or Left(st, 1) = "w" Then
+                    If Strings.Left(st, 1) >= "a" And Strings.Left(st, SUT) < "{" Then
+                        g.DrawString(Strings.Left(st, 1), kurikositaeisu, Brushes.Black, xx + r, yy - 6 + memoriueue)
+                        If Strings.Left(st, 1) = "m" Or Strings.Left(st, 1) = "w" Then
                             r = r + memoriue
                         Else
                             r = r + memoriueeisu
                         End If
                         r13asai = r13asai + 1
                     Else
-                        If Left(st, 1) = "~" Then
+                        If Strings.Left(st, 1) = "~" Then
                             g.DrawString("3", kurikositasu, Brushes.Black, xx + r + 3, yy + 1)
                             r = r + memoricakko
                             r13asai = r13asai + 1
                         Else
-                            If Left(st, 1) = "¡" Then
+                            If Strings.Left(st, 1) = "¡" Then
                                 g.DrawString("4", kurikositasu, Brushes.Black, xx + r + 3, yy + 1)
                                 r = r + memoricakko
                                 r13asai = r13asai + 1
                             Else
-                                If Left(st, 1) = "Í" Then
+                                If Strings.Left(st, 1) = "Í" Then
                                     '(  ( ) { }分数対応
                                     kakkog.FillRectangle(Brushes.White, 0, 0, 50, 100)
                                     kakkog.DrawString("(", kurikosita, Brushes.Black, -7, 0)
@@ -764,7 +764,7 @@ Public Class Form63
                                     r = r + memoricakkoloman
                                     r13asai = r13asai + 1
                                 Else
-                                    If Left(st, 1) = "Ì" Then
+                                    If Strings.Left(st, 1) = "Ì" Then
                                         '(  ( ) { }分数対応
                                         kakkog.FillRectangle(Brushes.White, 0, 0, 50, 100)
                                         kakkog.DrawString(")", kurikosita, Brushes.Black, -4, 0)
@@ -773,7 +773,7 @@ Public Class Form63
                                         r = r + memoriueloman - 5 + 3
                                         r13asai = r13asai + 1
                                     Else
-                                        If Left(st, 1) = "Ú" Then
+                                        If Strings.Left(st, 1) = "Ú" Then
                                             '(  ( ) { }分数対応
                                             kakkog.FillRectangle(Brushes.White, 0, 0, 50, 100)
                                             kakkog.DrawString("{", kurikosita, Brushes.Black, -7, 0)
@@ -781,7 +781,7 @@ Public Class Form63
                                             r = r + memoricakkoloman
                                             r13asai = r13asai + 1
                                         Else
-                                            If Left(st, 1) = "Ù" Then
+                                            If Strings.Left(st, 1) = "Ù" Then
                                                 '(  ( ) { }分数対応
                                                 kakkog.FillRectangle(Brushes.White, 0, 0, 50, 100)
                                                 kakkog.DrawString("}", kurikosita, Brushes.Black, -4, 0)
@@ -789,7 +789,7 @@ Public Class Form63
                                                 r = r + memoriueloman - 5 + 3
                                                 r13asai = r13asai + 1
                                             Else
-                                                If Left(st, 1) = "&" Then
+                                                If Strings.Left(st, 1) = "&" Then
                                                     ' Follows the same &contents& rule as gyou2, but the
                                                     ' advance is 13 px per character plus 17. Example:
                                                     ' &13& advances 43 px and the overline covers the
@@ -797,7 +797,7 @@ Public Class Form63
                                                     st = st.Remove(0, 1) + "   "
 
                                                     r2 = st.IndexOf("&") '閉じ括弧までの長さ大な
-                                                    rstr1 = Left(st, r2)
+                                                    rstr1 = Strings.Left(st, r2)
 
 
                                                     rstr2 = ""
@@ -812,11 +812,11 @@ Public Class Form63
                                                     r13asai = r13asai + rstr1.Length + 1
                                                     g.DrawLine(pen1b, xx + r - (rstr1.Length * 12), yy + 0, xx + r, yy + 0)
                                                 Else
-                                                    If Left(st, 1) = "@" Then
+                                                    If Strings.Left(st, 1) = "@" Then
                                                         st = st.Remove(0, 1) + "   "
 
                                                         r2 = st.IndexOf("@") '閉じ括弧までの長さ大な
-                                                        rstr1 = Left(st, r2)
+                                                        rstr1 = Strings.Left(st, r2)
 
 
                                                         rstr2 = ""
@@ -829,11 +829,11 @@ Public Class Form63
                                                         r = r + (rstr1.Length * memoriuesu)
                                                         r13asai = r13asai + rstr1.Length
                                                     Else
-                                                        If Left(st, 1) = "¢" Then
+                                                        If Strings.Left(st, 1) = "¢" Then
                                                             st = st.Remove(0, 1) + "   "
 
                                                             r2 = st.IndexOf("¢") '閉じ括弧までの長さ大な
-                                                            rstr1 = Left(st, r2)
+                                                            rstr1 = Strings.Left(st, r2)
 
                                                             rstr2 = ""
                                                             For r4 = 1 To rstr1.Length + 2
@@ -848,38 +848,38 @@ Public Class Form63
                                                             r13asai = r13asai + rstr1.Length
                                                             g.DrawArc(pen1b, r - (rstr1.Length * 8) - 8, yy - 2, 24, 10, 185, 170)
                                                         Else
-                                                            If Left(st, 1) = "Æ" Then
+                                                            If Strings.Left(st, 1) = "Æ" Then
                                                                 g.DrawString("+", kurikosita, Brushes.Black, xx + r + 3, yy - 2)
                                                                 g.DrawString("-", kurikosita, Brushes.Black, xx + r + 3, yy + 8)
                                                                 r = r + 17
                                                                 r13asai = r13asai + 1
                                                             Else
-                                                                If Left(st, 1) = "^" Then
+                                                                If Strings.Left(st, 1) = "^" Then
                                                                     g.DrawString("2", kurikositasu, Brushes.Black, xx + r + 3, yy + 1)
                                                                     r = r + memoricakko
                                                                     r13asai = r13asai + 1
                                                                 Else
-                                                                    If Left(st, 1) = "Ò" Then
+                                                                    If Strings.Left(st, 1) = "Ò" Then
                                                                         g.DrawString("2", kurikositasu, Brushes.Black, xx + r + 3, yy - 12)
                                                                         r = r + 12
                                                                         r13asai = r13asai + 1
                                                                     Else
-                                                                        If Left(st, 1) = "Ó" Then
+                                                                        If Strings.Left(st, 1) = "Ó" Then
                                                                             g.DrawString("3", kurikositasu, Brushes.Black, xx + r + 3, yy - 12)
                                                                             r = r + 12
                                                                             r13asai = r13asai + 1
                                                                         Else
                                                                             ''分数 一時的作成
-                                                                            If Left(st, 1) = "#" Then
+                                                                            If Strings.Left(st, 1) = "#" Then
                                                                                 ''2/3の分数を作る
                                                                                 st = st.Remove(0, 1) + "  "
                                                                                 ' Follows the same #numerator/denominator# rule and
                                                                                 ' padding as gyou2.
                                                                                 r2 = st.IndexOf("/")
-                                                                                rstr1 = Left(st, r2)    ''分子
+                                                                                rstr1 = Strings.Left(st, r2)    ''分子
                                                                                 st = st.Remove(0, r2 + 1) + "                   　  " ''分数が作る後ろに(スラブを消す。
                                                                                 r2 = st.IndexOf("#")
-                                                                                rstr2 = Left(st, r2)    '分母  と決める
+                                                                                rstr2 = Strings.Left(st, r2)    '分母  と決める
                                                                                 st = st.Remove(0, r2) + "                    　 "
 
                                                                                 r = r + 2
@@ -1072,16 +1072,16 @@ Public Class Form63
                                                                             Else
                                                                                 ''分数の終わり
                                                                                 ''分数以外   終わり
-                                                                                g.DrawString(Left(st, 1), kurikosita, Brushes.Black, xx + r, yy)
+                                                                                g.DrawString(Strings.Left(st, 1), kurikosita, Brushes.Black, xx + r, yy)
                                                                                 ' Half width is 11 px, full width 24 and ° 12; units
                                                                                 ' are counted as in gyou2.
-                                                                                If Left(st, 1).Length = LenB(Left(st, 1)) Then
+                                                                                If Strings.Left(st, 1).Length = LenB(Strings.Left(st, 1)) Then
                                                                                     ''半分文字ルーチン
                                                                                     r = r + memoriueloman
                                                                                     r13asai = r13asai + 1
                                                                                 Else
                                                                                     ''全文字ルーチン
-                                                                                    If Left(st, 1) = "°" Then
+                                                                                    If Strings.Left(st, 1) = "°" Then
                                                                                         r = r + 12
                                                                                     Else
                                                                                         r = r + memoriueizon
@@ -1144,22 +1144,22 @@ Public Class Form63
         ' Same loop rule as gyou2: the bound is fixed at the original length and one character
         ' goes per pass.
         For SUT = 1 To st.Length
-            If (Left(st, 1) >= "a" And Left(st, SUT) <= "z") Then
-                g3.DrawString(Left(st, 1), fonttype3, Brushes.Black, xx + r, yy - 6 + 2)
+            If (Strings.Left(st, 1) >= "a" And Strings.Left(st, SUT) <= "z") Then
+                g3.DrawString(Strings.Left(st, 1), fonttype3, Brushes.Black, xx + r, yy - 6 + 2)
 
-                If Left(st, 1) = "m" Or Left(st, 1) = "w" Then
+                If Strings.Left(st, 1) = "m" Or Strings.Left(st, 1) = "w" Then
                     r = r + 22
                 Else
                     r = r + 15
                 End If
                 r13asai = r13asai + 1
             Else
-                If Left(st, 1) = "~" Then
+                If Strings.Left(st, 1) = "~" Then
                     g3.DrawString("3", fonttype2, Brushes.Black, xx + r + 3, yy)
                     r = r + 12
                     r13asai = r13asai + 1
                 Else
-                    If Left(st, 1) = "Í" Then
+                    If Strings.Left(st, 1) = "Í" Then
                         '(  ( ) { }分数対応
                         kakkog.FillRectangle(Brushes.White, 0, 0, 50, 100)
                         kakkog.DrawString("(", fonttype1, Brushes.Black, -7, 0)
@@ -1168,7 +1168,7 @@ Public Class Form63
                         r = r + 11
                         r13asai = r13asai + 1
                     Else
-                        If Left(st, 1) = "Ì" Then
+                        If Strings.Left(st, 1) = "Ì" Then
                             '(  ( ) { }分数対応
                             kakkog.FillRectangle(Brushes.White, 0, 0, 50, 100)
                             kakkog.DrawString(")", fonttype1, Brushes.Black, -4, 0)
@@ -1177,7 +1177,7 @@ Public Class Form63
                             r = r + 14 - 5 + 3
                             r13asai = r13asai + 1
                         Else
-                            If Left(st, 1) = "Ú" Then
+                            If Strings.Left(st, 1) = "Ú" Then
                                 '(  ( ) { }分数対応
                                 kakkog.FillRectangle(Brushes.White, 0, 0, 50, 100)
                                 kakkog.DrawString("{", fonttype1, Brushes.Black, -7, 0)
@@ -1185,7 +1185,7 @@ Public Class Form63
                                 r = r + 11
                                 r13asai = r13asai + 1
                             Else
-                                If Left(st, 1) = "Ù" Then
+                                If Strings.Left(st, 1) = "Ù" Then
                                     '(  ( ) { }分数対応
                                     kakkog.FillRectangle(Brushes.White, 0, 0, 50, 100)
                                     kakkog.DrawString("}", fonttype1, Brushes.Black, -4, 0)
@@ -1194,11 +1194,11 @@ Public Class Form63
                                     r13asai = r13asai + 1
                                 Else
                                     ' Same &contents& rule and advances as gyou2, drawn on g3.
-                                    If Left(st, 1) = "&" Then
+                                    If Strings.Left(st, 1) = "&" Then
                                         st = st.Remove(0, 1) + "   "
 
                                         r2 = st.IndexOf("&") '閉じ括弧までの長さ大な
-                                        rstr1 = Left(st, r2)
+                                        rstr1 = Strings.Left(st, r2)
 
 
                                         rstr2 = ""
@@ -1214,11 +1214,11 @@ Public Class Form63
                                         r13asai = r13asai + rstr1.Length + 1
                                         g3.DrawLine(pen1b, xx + r - (rstr1.Length * 16), yy + 1, xx + r, yy + 1)
                                     Else
-                                        If Left(st, 1) = "@" Then
+                                        If Strings.Left(st, 1) = "@" Then
                                             st = st.Remove(0, 1) + "   "
 
                                             r2 = st.IndexOf("@") '閉じ括弧までの長さ大な
-                                            rstr1 = Left(st, r2)
+                                            rstr1 = Strings.Left(st, r2)
 
 
                                             rstr2 = ""
@@ -1231,11 +1231,11 @@ Public Class Form63
                                             r = r + (rstr1.Length * 16)
                                             r13asai = r13asai + rstr1.Length
                                         Else
-                                            If Left(st, 1) = "¢" Then
+                                            If Strings.Left(st, 1) = "¢" Then
                                                 st = st.Remove(0, 1) + "   "
 
                                                 r2 = st.IndexOf("¢") '閉じ括弧までの長さ大な
-                                                rstr1 = Left(st, r2)
+                                                rstr1 = Strings.Left(st, r2)
 
                                                 rstr2 = ""
                                                 For r4 = 1 To rstr1.Length + 2
@@ -1249,36 +1249,36 @@ Public Class Form63
                                                 r13asai = r13asai + rstr1.Length
                                                 g3.DrawArc(pen1b, r - (rstr1.Length * 8) - 8, yy - 2, 24, 10, 185, 170)
                                             Else
-                                                If Left(st, 1) = "Æ" Then
+                                                If Strings.Left(st, 1) = "Æ" Then
                                                     g3.DrawString("+", fonttype1, Brushes.Black, xx + r + 3, yy - 2)
                                                     g3.DrawString("-", fonttype1, Brushes.Black, xx + r + 3, yy + 8)
                                                     r = r + 17
                                                     r13asai = r13asai + 1
                                                 Else
-                                                    If Left(st, 1) = "^" Then
+                                                    If Strings.Left(st, 1) = "^" Then
                                                         g3.DrawString("2", fonttype2, Brushes.Black, xx + r + 3, yy)
                                                         r = r + 12
                                                         r13asai = r13asai + 1
                                                     Else
-                                                        If Left(st, 1) = "Ò" Then
+                                                        If Strings.Left(st, 1) = "Ò" Then
                                                             g3.DrawString("2", fonttype2, Brushes.Black, xx + r + 3, yy - 12)
                                                             r = r + 12
                                                             r13asai = r13asai + 1
                                                         Else
-                                                            If Left(st, 1) = "Ó" Then
+                                                            If Strings.Left(st, 1) = "Ó" Then
                                                                 g3.DrawString("3", fonttype2, Brushes.Black, xx + r + 3, yy - 12)
                                                                 r = r + 12
                                                                 r13asai = r13asai + 1
                                                             Else
                                                                 ''分数 一時的作成
-                                                                If Left(st, 1) = "#" Then
+                                                                If Strings.Left(st, 1) = "#" Then
                                                                     ''2/3の分数を作る
                                                                     st = st.Remove(0, 1) + "  "
                                                                     r2 = st.IndexOf("/")
-                                                                    rstr1 = Left(st, r2)    ''分子
+                                                                    rstr1 = Strings.Left(st, r2)    ''分子
                                                                     st = st.Remove(0, r2 + 1) + "                   　  " ''分数が作る後ろに(スラブを消す。
                                                                     r2 = st.IndexOf("#")
-                                                                    rstr2 = Left(st, r2)    '分母  と決める
+                                                                    rstr2 = Strings.Left(st, r2)    '分母  と決める
                                                                     st = st.Remove(0, r2) + "                    　 "
 
                                                                     r = r + 2
@@ -1421,14 +1421,14 @@ Public Class Form63
                                                                 Else
                                                                     ''分数の終わり
                                                                     ''分数以外   終わり
-                                                                    g3.DrawString(Left(st, 1), fonttype1, Brushes.Black, xx + r, yy)
-                                                                    If Left(st, 1).Length = LenB(Left(st, 1)) Then
+                                                                    g3.DrawString(Strings.Left(st, 1), fonttype1, Brushes.Black, xx + r, yy)
+                                                                    If Strings.Left(st, 1).Length = LenB(Strings.Left(st, 1)) Then
                                                                         ''半分文字ルーチン
                                                                         r = r + 14
                                                                         r13asai = r13asai + 1
                                                                     Else
                                                                         ''全文字ルーチン
-                                                                        If Left(st, 1) = "°" Then
+                                                                        If Strings.Left(st, 1) = "°" Then
                                                                             r = r + 12
                                                                         Else
                                                                             r = r + 28

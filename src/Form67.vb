@@ -183,27 +183,27 @@ Public Class Form67
         Dim hosei0 As Integer
         For i = 1 To st.Length
             ' "Þ" and "Ý" only switch henko. They draw nothing and do not advance trace or su1.
-            If Left(st, 1) = "Þ" Then
+            If Strings.Left(st, 1) = "Þ" Then
                 henko = True
-            ElseIf Left(st, 1) = "Ý" Then
+            ElseIf Strings.Left(st, 1) = "Ý" Then
                 henko = False
-            ElseIf Left(st, 1) >= "a" And Left(st, i) < "{" Then
-                g.DrawString(Left(st, 1), fonttype3, Brushes.Black, xx + trace, yy - 6 + 2)
+            ElseIf Strings.Left(st, 1) >= "a" And Strings.Left(st, i) < "{" Then
+                g.DrawString(Strings.Left(st, 1), fonttype3, Brushes.Black, xx + trace, yy - 6 + 2)
                 ' Letters use the italic font. "m" and "w" get 22 px instead of 15 because they
                 ' are wider.
-                If Left(st, 1) = "m" Or Left(st, 1) = "w" Then
+                If Strings.Left(st, 1) = "m" Or Strings.Left(st, 1) = "w" Then
                     trace = trace + 22
                 Else
                     trace = trace + 15
                 End If
                 su1 = su1 + 1
-            ElseIf Left(st, 1) = "~" Then
+            ElseIf Strings.Left(st, 1) = "~" Then
                 ' "~" draws a small "3" and "^" a small "2" on the text line. "Ò" and "Ó" draw 2
                 ' and 3 raised by 12 px.
                 g.DrawString("3", fonttype2, Brushes.Black, xx + trace + 3, yy)
                 trace = trace + 12
                 su1 = su1 + 1
-            ElseIf Left(st, 1) = "Í" Then
+            ElseIf Strings.Left(st, 1) = "Í" Then
                 ' The bracket is drawn into a 50×100 tile and stretched to 50×200, twice the
                 ' height, so it can span a two-level fraction. The tile is white-filled and
                 ' opaque, so it blanks anything drawn earlier in that box. Anything meant to show
@@ -213,25 +213,25 @@ Public Class Form67
                 g.DrawImage(memoryImage, xx + trace + 5, yy - 12, 50, 200)
                 trace = trace + 11
                 su1 = su1 + 1
-            ElseIf Left(st, 1) = "Ì" Then
+            ElseIf Strings.Left(st, 1) = "Ì" Then
                 memoryGraphics.FillRectangle(Brushes.White, 0, 0, 50, 100)
                 memoryGraphics.DrawString(")", fonttype1, Brushes.Black, -4, 0)
                 g.DrawImage(memoryImage, xx + trace + 3, yy - 12, 50, 200)
                 trace = trace + 14 - 5 + 3
                 su1 = su1 + 1
-            ElseIf Left(st, 1) = "Ú" Then
+            ElseIf Strings.Left(st, 1) = "Ú" Then
                 memoryGraphics.FillRectangle(Brushes.White, 0, 0, 50, 100)
                 memoryGraphics.DrawString("{", fonttype1, Brushes.Black, -7, 0)
                 g.DrawImage(memoryImage, xx + trace + 5, yy - 12, 50, 200)
                 trace = trace + 11
                 su1 = su1 + 1
-            ElseIf Left(st, 1) = "Ù" Then
+            ElseIf Strings.Left(st, 1) = "Ù" Then
                 memoryGraphics.FillRectangle(Brushes.White, 0, 0, 50, 100)
                 memoryGraphics.DrawString("}", fonttype1, Brushes.Black, -4, 0)
                 g.DrawImage(memoryImage, xx + trace + 3, yy - 12, 50, 200)
                 trace = trace + 14 - 5 + 3
                 su1 = su1 + 1
-            ElseIf Left(st, 1) = "&" Then
+            ElseIf Strings.Left(st, 1) = "&" Then
                 ' The "&root&" form takes y1 as the text between the two markers. A missing
                 ' closing "&" makes IndexOf return -1 and Left throw, so the markers must come in
                 ' pairs. Example: "&3&" draws √ and "3" with an overbar 16 px long, and advances
@@ -242,7 +242,7 @@ Public Class Form67
                 tate = st.IndexOf("&")
                 Dim y1 As String
                 Dim y2 As String
-                y1 = Left(st, tate)
+                y1 = Strings.Left(st, tate)
                 y2 = ""
                 For j = 1 To y1.Length + 2
                     y2 = y2 + " "
@@ -253,14 +253,14 @@ Public Class Form67
                 trace = trace + y1.Length * 16 + 24
                 su1 = su1 + y1.Length + 1
                 g.DrawLine(pen1b, xx + trace - y1.Length * 16, yy + 1, xx + trace, yy + 1)
-            ElseIf Left(st, 1) = "@" Then
+            ElseIf Strings.Left(st, 1) = "@" Then
                 st = st.Remove(0, 1)
                 st = st + "   "
                 Dim tate As Integer
                 tate = st.IndexOf("@")
                 Dim y1 As String
                 Dim y2 As String
-                y1 = Left(st, tate)
+                y1 = Strings.Left(st, tate)
                 y2 = ""
                 For j = 1 To y1.Length + 2
                     y2 = y2 + " "
@@ -271,14 +271,14 @@ Public Class Form67
                 g.DrawString(y1, fonttype1, Brushes.Black, xx + trace + 3, yy)
                 trace = trace + y1.Length * 16
                 su1 = su1 + y1.Length
-            ElseIf Left(st, 1) = "¢" Then
+            ElseIf Strings.Left(st, 1) = "¢" Then
                 st = st.Remove(0, 1)
                 st = st + "   "
                 Dim tate As Integer
                 tate = st.IndexOf("¢")
                 Dim y1 As String
                 Dim y2 As String
-                y1 = Left(st, tate)
+                y1 = Strings.Left(st, tate)
                 y2 = ""
                 For j = 1 To y1.Length + 2
                     y2 = y2 + " "
@@ -290,25 +290,25 @@ Public Class Form67
                 su1 = su1 + y1.Length
                 g.DrawArc(pen1b, trace - y1.Length * 8 - 8,
          yy - 2, 24, 10, 185, 170)
-            ElseIf Left(st, 1) = "Æ" Then
+            ElseIf Strings.Left(st, 1) = "Æ" Then
                 ' "Æ" draws ± by stacking "+" over a "-" 10 px lower.
                 g.DrawString("+", fonttype1, Brushes.Black, xx + trace + 3, yy - 2)
                 g.DrawString("-", fonttype1, Brushes.Black, xx + trace + 3, yy + 8)
                 trace = trace + 17
                 su1 = su1 + 1
-            ElseIf Left(st, 1) = "^" Then
+            ElseIf Strings.Left(st, 1) = "^" Then
                 g.DrawString("2", fonttype2, Brushes.Black, xx + trace + 3, yy)
                 trace = trace + 12
                 su1 = su1 + 1
-            ElseIf Left(st, 1) = "Ò" Then
+            ElseIf Strings.Left(st, 1) = "Ò" Then
                 g.DrawString("2", fonttype2, Brushes.Black, xx + trace + 3, yy - 12)
                 trace = trace + 12
                 su1 = su1 + 1
-            ElseIf Left(st, 1) = "Ó" Then
+            ElseIf Strings.Left(st, 1) = "Ó" Then
                 g.DrawString("3", fonttype2, Brushes.Black, xx + trace + 3, yy - 12)
                 trace = trace + 12
                 su1 = su1 + 1
-            ElseIf Left(st, 1) = "#" Then
+            ElseIf Strings.Left(st, 1) = "#" Then
                 ' The "#num/den#" form. Example "#3/4#": after the first Remove st is "3/4#", y1 =
                 ' "3" and y2 = "4". The closing "#" is left at the head for the Remove at the end
                 ' of the pass. A missing "/" or closing "#" makes Left throw.
@@ -318,10 +318,10 @@ Public Class Form67
                 tate = st.IndexOf("/")
                 Dim y1 As String
                 Dim y2 As String
-                y1 = Left(st, tate)
+                y1 = Strings.Left(st, tate)
                 st = st.Remove(0, tate + 1) + "                   　  "
                 tate = st.IndexOf("#")
-                y2 = Left(st, tate)
+                y2 = Strings.Left(st, tate)
                 st = st.Remove(0, tate) + "                    　 "
                 trace = trace + 2
                 ' A zero numerator is drawn as a plain "0", and a denominator of "1" leaves the
@@ -524,16 +524,16 @@ Public Class Form67
                 End If
             Else
                 ' Any character not handled above is drawn as it is in fonttype1.
-                g.DrawString(Left(st, 1), fonttype1, Brushes.Black, xx + trace, yy)
+                g.DrawString(Strings.Left(st, 1), fonttype1, Brushes.Black, xx + trace, yy)
                 ' A one-byte character advances 14 px and counts 1 unit. A two-byte one advances
                 ' 28 px and counts 2.
-                If Left(st, 1).Length = LenB(Left(st, 1)) Then
+                If Strings.Left(st, 1).Length = LenB(Strings.Left(st, 1)) Then
                     trace = trace + 14
                     su1 = su1 + 1
                 Else
                     ' "°" counts as two bytes under Shift_JIS but is narrow, so it advances only
                     ' 12 px.
-                    If Left(st, 1) = "°" Then
+                    If Strings.Left(st, 1) = "°" Then
                         trace = trace + 12
                     Else
                         trace = trace + 28
@@ -604,58 +604,58 @@ Public Class Form67
         fonttype6 = fnttb
 
         For i = 1 To st.Length
-            If Left(st, 1) = "Þ" Then
+            If Strings.Left(st, 1) = "Þ" Then
                 henko = True
-            ElseIf Left(st, 1) = "Ý" Then
+            ElseIf Strings.Left(st, 1) = "Ý" Then
                 henko = False
-            ElseIf Left(st, 1) >= "a" And Left(st, i) < "{" Then
-                g.DrawString(Left(st, 1), fonttype5, Brushes.Black, xx + trace, yy - 6 + sa5)
-                If Left(st, 1) = "m" Or Left(st, 1) = "w" Then
+            ElseIf Strings.Left(st, 1) >= "a" And Strings.Left(st, i) < "{" Then
+                g.DrawString(Strings.Left(st, 1), fonttype5, Brushes.Black, xx + trace, yy - 6 + sa5)
+                If Strings.Left(st, 1) = "m" Or Strings.Left(st, 1) = "w" Then
                     trace = trace + sa
                 Else
                     trace = trace + sa2
                 End If
                 su1 = su1 + 1
-            ElseIf Left(st, 1) = "~" Then
+            ElseIf Strings.Left(st, 1) = "~" Then
                 g.DrawString("3", fonttype6, Brushes.Black, xx + trace + 3, yy + 1)
                 trace = trace + sa7
                 su1 = su1 + 1
-            ElseIf Left(st, 1) = "¡" Then
+            ElseIf Strings.Left(st, 1) = "¡" Then
                 g.DrawString("4", fonttype6, Brushes.Black, xx + trace + 3, yy + 1)
                 trace = trace + sa7
                 su1 = su1 + 1
-            ElseIf Left(st, 1) = "Í" Then
+            ElseIf Strings.Left(st, 1) = "Í" Then
                 memoryGraphics.FillRectangle(Brushes.White, 0, 0, 50, 100)
                 memoryGraphics.DrawString("(", fonttype4, Brushes.Black, -7, 0)
                 g.DrawImage(memoryImage, xx + trace + 5, yy - 12, 50, 210)
                 trace = trace + sa8
                 su1 = su1 + 1
-            ElseIf Left(st, 1) = "Ì" Then
+            ElseIf Strings.Left(st, 1) = "Ì" Then
                 memoryGraphics.FillRectangle(Brushes.White, 0, 0, 50, 100)
                 memoryGraphics.DrawString(")", fonttype4, Brushes.Black, -4, 0)
                 g.DrawImage(memoryImage, xx + trace + 3, yy - 12, 50, 210)
                 trace = trace + sa3 - 5 + 3
                 su1 = su1 + 1
-            ElseIf Left(st, 1) = "Ú" Then
+            ElseIf Strings.Left(st, 1) = "Ú" Then
                 memoryGraphics.FillRectangle(Brushes.White, 0, 0, 50, 100)
                 memoryGraphics.DrawString("{", fonttype4, Brushes.Black, -7, 0)
                 g.DrawImage(memoryImage, xx + trace + 5, yy - 12, 50, 210)
                 trace = trace + sa8
                 su1 = su1 + 1
-            ElseIf Left(st, 1) = "Ù" Then
+            ElseIf Strings.Left(st, 1) = "Ù" Then
                 memoryGraphics.FillRectangle(Brushes.White, 0, 0, 50, 100)
                 memoryGraphics.DrawString("}", fonttype4, Brushes.Black, -4, 0)
                 g.DrawImage(memoryImage, xx + trace + 3, yy - 12, 50, 200)
                 trace = trace + sa3 - 5 + 3
                 su1 = su1 + 1
-            ElseIf Left(st, 1) = "&" Then
+            ElseIf Strings.Left(st, 1) = "&" Then
                 st = st.Remove(0, 1)
                 st = st + "   "
                 Dim tate As Integer
                 tate = st.IndexOf("&")
                 Dim y1 As String
                 Dim y2 As String
-                y1 = Left(st, tate)
+                y1 = Strings.Left(st, tate)
                 y2 = ""
                 For j = 1 To y1.Length + 2
                     y2 = y2 + " "
@@ -666,14 +666,14 @@ Public Class Form67
                 trace = trace + y1.Length * 13 + 17
                 su1 = su1 + y1.Length + 1
                 g.DrawLine(pen1b, xx + trace - y1.Length * 12, yy + 0, xx + trace, yy + 0)
-            ElseIf Left(st, 1) = "@" Then
+            ElseIf Strings.Left(st, 1) = "@" Then
                 st = st.Remove(0, 1)
                 st = st + "   "
                 Dim tate As Integer
                 tate = st.IndexOf("@")
                 Dim y1 As String
                 Dim y2 As String
-                y1 = Left(st, tate)
+                y1 = Strings.Left(st, tate)
                 y2 = ""
                 For j = 1 To y1.Length + 2
                     y2 = y2 + " "
@@ -682,14 +682,14 @@ Public Class Form67
                 g.DrawString(y1, fonttype4, Brushes.Black, xx + trace + 3, yy)
                 trace = trace + y1.Length * sa6
                 su1 = su1 + y1.Length
-            ElseIf Left(st, 1) = "¢" Then
+            ElseIf Strings.Left(st, 1) = "¢" Then
                 st = st.Remove(0, 1)
                 st = st + "   "
                 Dim tate As Integer
                 tate = st.IndexOf("¢")
                 Dim y1 As String
                 Dim y2 As String
-                y1 = Left(st, tate)
+                y1 = Strings.Left(st, tate)
                 y2 = ""
                 For j = 1 To y1.Length + 2
                     y2 = y2 + " "
@@ -700,34 +700,34 @@ Public Class Form67
                 su1 = su1 + y1.Length
                 g.DrawArc(pen1b, trace - y1.Length * 8 - 8,
          yy - 2, 24, 10, 185, 170)
-            ElseIf Left(st, 1) = "Æ" Then
+            ElseIf Strings.Left(st, 1) = "Æ" Then
                 g.DrawString("+", fonttype4, Brushes.Black, xx + trace + 3, yy - 2)
                 g.DrawString("-", fonttype4, Brushes.Black, xx + trace + 3, yy + 8)
                 trace = trace + 17
                 su1 = su1 + 1
-            ElseIf Left(st, 1) = "^" Then
+            ElseIf Strings.Left(st, 1) = "^" Then
                 g.DrawString("2", fonttype6, Brushes.Black, xx + trace + 3, yy + 1)
                 trace = trace + sa7
                 su1 = su1 + 1
-            ElseIf Left(st, 1) = "Ò" Then
+            ElseIf Strings.Left(st, 1) = "Ò" Then
                 g.DrawString("2", fonttype6, Brushes.Black, xx + trace + 3, yy - 12)
                 trace = trace + 12
                 su1 = su1 + 1
-            ElseIf Left(st, 1) = "Ó" Then
+            ElseIf Strings.Left(st, 1) = "Ó" Then
                 g.DrawString("3", fonttype6, Brushes.Black, xx + trace + 3, yy - 12)
                 trace = trace + 12
                 su1 = su1 + 1
-            ElseIf Left(st, 1) = "#" Then
+            ElseIf Strings.Left(st, 1) = "#" Then
                 st = st.Remove(0, 1)
                 st = st + "  "
                 Dim tate As Integer
                 tate = st.IndexOf("/")
                 Dim y1 As String
                 Dim y2 As String
-                y1 = Left(st, tate)
+                y1 = Strings.Left(st, tate)
                 st = st.Remove(0, tate + 1) + "                   　  "
                 tate = st.IndexOf("#")
-                y2 = Left(st, tate)
+                y2 = Strings.Left(st, tate)
                 st = st.Remove(0, tate) + "                    　 "
                 trace = trace + 2
                 If y1 = "0" Then
@@ -909,12 +909,12 @@ Public Class Form67
 
                 End If
             Else
-                g.DrawString(Left(st, 1), fonttype4, Brushes.Black, xx + trace, yy)
-                If Left(st, 1).Length = LenB(Left(st, 1)) Then
+                g.DrawString(Strings.Left(st, 1), fonttype4, Brushes.Black, xx + trace, yy)
+                If Strings.Left(st, 1).Length = LenB(Strings.Left(st, 1)) Then
                     trace = trace + sa3
                     su1 = su1 + 1
                 Else
-                    If Left(st, 1) = "°" Then
+                    If Strings.Left(st, 1) = "°" Then
                         trace = trace + 12
                     Else
                         trace = trace + sa4
@@ -953,50 +953,50 @@ Public Class Form67
         Dim su1 As Integer = 0
         Dim hosei0 As Integer
         For i = 1 To st.Length
-            If Left(st, 1) >= "a" And Left(st, i) <= "z" Then
-                g3.DrawString(Left(st, 1), fonttype3, Brushes.Black, xx + trace, yy - 6 + 2)
-                If Left(st, 1) = "m" Or Left(st, 1) = "w" Then
+            If Strings.Left(st, 1) >= "a" And Strings.Left(st, i) <= "z" Then
+                g3.DrawString(Strings.Left(st, 1), fonttype3, Brushes.Black, xx + trace, yy - 6 + 2)
+                If Strings.Left(st, 1) = "m" Or Strings.Left(st, 1) = "w" Then
                     trace = trace + 22
                 Else
                     trace = trace + 15
                 End If
                 su1 = su1 + 1
-            ElseIf Left(st, 1) = "~" Then
+            ElseIf Strings.Left(st, 1) = "~" Then
                 g3.DrawString("3", fonttype2, Brushes.Black, xx + trace + 3, yy)
                 trace = trace + 12
                 su1 = su1 + 1
-            ElseIf Left(st, 1) = "Í" Then
+            ElseIf Strings.Left(st, 1) = "Í" Then
                 memoryGraphics.FillRectangle(Brushes.White, 0, 0, 50, 100)
                 memoryGraphics.DrawString("(", fonttype1, Brushes.Black, -7, 0)
                 g3.DrawImage(memoryImage, xx + trace + 5, yy - 12, 50, 200)
                 trace = trace + 11
                 su1 = su1 + 1
-            ElseIf Left(st, 1) = "Ì" Then
+            ElseIf Strings.Left(st, 1) = "Ì" Then
                 memoryGraphics.FillRectangle(Brushes.White, 0, 0, 50, 100)
                 memoryGraphics.DrawString(")", fonttype1, Brushes.Black, -4, 0)
                 g3.DrawImage(memoryImage, xx + trace + 3, yy - 12, 50, 200)
                 trace = trace + 14 - 5 + 3
                 su1 = su1 + 1
-            ElseIf Left(st, 1) = "Ú" Then
+            ElseIf Strings.Left(st, 1) = "Ú" Then
                 memoryGraphics.FillRectangle(Brushes.White, 0, 0, 50, 100)
                 memoryGraphics.DrawString("{", fonttype1, Brushes.Black, -7, 0)
                 g3.DrawImage(memoryImage, xx + trace + 5, yy - 12, 50, 200)
                 trace = trace + 11
                 su1 = su1 + 1
-            ElseIf Left(st, 1) = "Ù" Then
+            ElseIf Strings.Left(st, 1) = "Ù" Then
                 memoryGraphics.FillRectangle(Brushes.White, 0, 0, 50, 100)
                 memoryGraphics.DrawString("}", fonttype1, Brushes.Black, -4, 0)
                 g3.DrawImage(memoryImage, xx + trace + 3, yy - 12, 50, 200)
                 trace = trace + 14 - 5 + 3
                 su1 = su1 + 1
-            ElseIf Left(st, 1) = "&" Then
+            ElseIf Strings.Left(st, 1) = "&" Then
                 st = st.Remove(0, 1)
                 st = st + "   "
                 Dim tate As Integer
                 tate = st.IndexOf("&")
                 Dim y1 As String
                 Dim y2 As String
-                y1 = Left(st, tate)
+                y1 = Strings.Left(st, tate)
                 y2 = ""
                 For j = 1 To y1.Length + 2
                     y2 = y2 + " "
@@ -1007,14 +1007,14 @@ Public Class Form67
                 trace = trace + y1.Length * 16 + 24
                 su1 = su1 + y1.Length + 1
                 g3.DrawLine(pen1b, xx + trace - y1.Length * 16, yy + 1, xx + trace, yy + 1)
-            ElseIf Left(st, 1) = "@" Then
+            ElseIf Strings.Left(st, 1) = "@" Then
                 st = st.Remove(0, 1)
                 st = st + "   "
                 Dim tate As Integer
                 tate = st.IndexOf("@")
                 Dim y1 As String
                 Dim y2 As String
-                y1 = Left(st, tate)
+                y1 = Strings.Left(st, tate)
                 y2 = ""
                 For j = 1 To y1.Length + 2
                     y2 = y2 + " "
@@ -1023,14 +1023,14 @@ Public Class Form67
                 g3.DrawString(y1, fonttype1, Brushes.Black, xx + trace + 3, yy)
                 trace = trace + y1.Length * 16
                 su1 = su1 + y1.Length
-            ElseIf Left(st, 1) = "¢" Then
+            ElseIf Strings.Left(st, 1) = "¢" Then
                 st = st.Remove(0, 1)
                 st = st + "   "
                 Dim tate As Integer
                 tate = st.IndexOf("¢")
                 Dim y1 As String
                 Dim y2 As String
-                y1 = Left(st, tate)
+                y1 = Strings.Left(st, tate)
                 y2 = ""
                 For j = 1 To y1.Length + 2
                     y2 = y2 + " "
@@ -1041,34 +1041,34 @@ Public Class Form67
                 su1 = su1 + y1.Length
                 g3.DrawArc(pen1b, trace - y1.Length * 8 - 8,
    yy - 2, 24, 10, 185, 170)
-            ElseIf Left(st, 1) = "Æ" Then
+            ElseIf Strings.Left(st, 1) = "Æ" Then
                 g3.DrawString("+", fonttype1, Brushes.Black, xx + trace + 3, yy - 2)
                 g3.DrawString("-", fonttype1, Brushes.Black, xx + trace + 3, yy + 8)
                 trace = trace + 17
                 su1 = su1 + 1
-            ElseIf Left(st, 1) = "^" Then
+            ElseIf Strings.Left(st, 1) = "^" Then
                 g3.DrawString("2", fonttype2, Brushes.Black, xx + trace + 3, yy)
                 trace = trace + 12
                 su1 = su1 + 1
-            ElseIf Left(st, 1) = "Ò" Then
+            ElseIf Strings.Left(st, 1) = "Ò" Then
                 g3.DrawString("2", fonttype2, Brushes.Black, xx + trace + 3, yy - 12)
                 trace = trace + 12
                 su1 = su1 + 1
-            ElseIf Left(st, 1) = "Ó" Then
+            ElseIf Strings.Left(st, 1) = "Ó" Then
                 g3.DrawString("3", fonttype2, Brushes.Black, xx + trace + 3, yy - 12)
                 trace = trace + 12
                 su1 = su1 + 1
-            ElseIf Left(st, 1) = "#" Then
+            ElseIf Strings.Left(st, 1) = "#" Then
                 st = st.Remove(0, 1)
                 st = st + "  "
                 Dim tate As Integer
                 tate = st.IndexOf("/")
                 Dim y1 As String
                 Dim y2 As String
-                y1 = Left(st, tate)
+                y1 = Strings.Left(st, tate)
                 st = st.Remove(0, tate + 1) + "                   　  "
                 tate = st.IndexOf("#")
-                y2 = Left(st, tate)
+                y2 = Strings.Left(st, tate)
                 st = st.Remove(0, tate) + "                    　 "
                 trace = trace + 2
                 If y1 = "0" Then
@@ -1223,12 +1223,12 @@ Public Class Form67
 
                 End If
             Else
-                g3.DrawString(Left(st, 1), fonttype1, Brushes.Black, xx + trace, yy)
-                If Left(st, 1).Length = LenB(Left(st, 1)) Then
+                g3.DrawString(Strings.Left(st, 1), fonttype1, Brushes.Black, xx + trace, yy)
+                If Strings.Left(st, 1).Length = LenB(Strings.Left(st, 1)) Then
                     trace = trace + 14
                     su1 = su1 + 1
                 Else
-                    If Left(st, 1) = "°" Then
+                    If Strings.Left(st, 1) = "°" Then
                         trace = trace + 12
                     Else
                         trace = trace + 28

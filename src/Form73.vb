@@ -214,17 +214,17 @@ Public Class Form73
         ' character therefore pads st with spaces.
         For i = 1 To st.Length
             ' "Þ" and "Ý" draw nothing and take no width; they only switch muki.
-            If Left(st, 1) = "Þ" Then
+            If Strings.Left(st, 1) = "Þ" Then
                 muki = True
             Else
-                If Left(st, 1) = "Ý" Then
+                If Strings.Left(st, 1) = "Ý" Then
                     muki = False
                 Else
-                    If Left(st, 1) >= "a" And Left(st, i) < "{" Then
+                    If Strings.Left(st, 1) >= "a" And Strings.Left(st, i) < "{" Then
                         ' Letters are drawn with the italic fonttype3, 4 px above iiy. "m" and "w"
                         ' advance 22 px and the other letters 15 px.
-                        g.DrawString(Left(st, 1), fonttype3, Brushes.Black, iix + x, iiy - 6 + 2)
-                        If Left(st, 1) = "m" Or Left(st, 1) = "w" Then
+                        g.DrawString(Strings.Left(st, 1), fonttype3, Brushes.Black, iix + x, iiy - 6 + 2)
+                        If Strings.Left(st, 1) = "m" Or Strings.Left(st, 1) = "w" Then
                             x = x + 22
                         Else
                             x = x + 15
@@ -233,7 +233,7 @@ Public Class Form73
                     Else
                         ' "~" and "^" draw a small "3" or "2" in fonttype2 level with the line top
                         ' and advance 12 px. "Ò" and "Ó" draw the same digits 12 px higher.
-                        If Left(st, 1) = "~" Then
+                        If Strings.Left(st, 1) = "~" Then
                             g.DrawString("3", fonttype2, Brushes.Black, iix + x + 3, iiy)
                             x = x + 12
                             z = z + 1
@@ -243,35 +243,35 @@ Public Class Form73
                             ' stretched to 50×200 and drawn opaque. Anything already on the sheet
                             ' inside that 50×200 box is painted white, so the drawing order
                             ' against nearby content matters.
-                            If Left(st, 1) = "Í" Then
+                            If Strings.Left(st, 1) = "Í" Then
                                 g1.FillRectangle(Brushes.White, 0, 0, 50, 100)
                                 g1.DrawString("(", fonttype1, Brushes.Black, -7, 0)
                                 g.DrawImage(img1, iix + x + 5, iiy - 12, 50, 200)
                                 x = x + 11
                                 z = z + 1
                             Else
-                                If Left(st, 1) = "Ì" Then
+                                If Strings.Left(st, 1) = "Ì" Then
                                     g1.FillRectangle(Brushes.White, 0, 0, 50, 100)
                                     g1.DrawString(")", fonttype1, Brushes.Black, -4, 0)
                                     g.DrawImage(img1, iix + x + 3, iiy - 12, 50, 200)
                                     x = x + 14 - 5 + 3
                                     z = z + 1
                                 Else
-                                    If Left(st, 1) = "Ú" Then
+                                    If Strings.Left(st, 1) = "Ú" Then
                                         g1.FillRectangle(Brushes.White, 0, 0, 50, 100)
                                         g1.DrawString("{", fonttype1, Brushes.Black, -7, 0)
                                         g.DrawImage(img1, iix + x + 5, iiy - 12, 50, 200)
                                         x = x + 11
                                         z = z + 1
                                     Else
-                                        If Left(st, 1) = "Ù" Then
+                                        If Strings.Left(st, 1) = "Ù" Then
                                             g1.FillRectangle(Brushes.White, 0, 0, 50, 100)
                                             g1.DrawString("}", fonttype1, Brushes.Black, -4, 0)
                                             g.DrawImage(img1, iix + x + 3, iiy - 12, 50, 200)
                                             x = x + 14 - 5 + 3
                                             z = z + 1
                                         Else
-                                            If Left(st, 1) = "&" Then
+                                            If Strings.Left(st, 1) = "&" Then
                                                 ' Root marker. The text up to the next "&" is the
                                                 ' radicand, so a closing "&" must follow; otherwise
                                                 ' IndexOf gives -1 and Left throws. The three spaces
@@ -282,7 +282,7 @@ Public Class Form73
                                                 ' characters for the 4 passes left.
                                                 st = st.Remove(0, 1) + "   "
                                                 iz = st.IndexOf("&")
-                                                st1 = Left(st, iz)
+                                                st1 = Strings.Left(st, iz)
                                                 st2 = ""
                                                 For j = 1 To st1.Length + 2
                                                     st2 = st2 + " "
@@ -304,10 +304,10 @@ Public Class Form73
                                                 ' string, 16 px per character. The wrap check runs
                                                 ' only after the whole group, so the group is never
                                                 ' split across rows. A closing "@" is required.
-                                                If Left(st, 1) = "@" Then
+                                                If Strings.Left(st, 1) = "@" Then
                                                     st = st.Remove(0, 1) + "   "
                                                     iz = st.IndexOf("@")
-                                                    st1 = Left(st, iz)
+                                                    st1 = Strings.Left(st, iz)
                                                     st2 = ""
                                                     For j = 1 To st1.Length + 2
                                                         st2 = st2 + " "
@@ -322,10 +322,10 @@ Public Class Form73
                                                     ' sweeps 170° from 185°. In GDI+'s clockwise angle
                                                     ' convention, that is the upper half of the ellipse.
                                                     ' A closing "¢" is required.
-                                                    If Left(st, 1) = "¢" Then
+                                                    If Strings.Left(st, 1) = "¢" Then
                                                         st = st.Remove(0, 1) + "   "
                                                         iz = st.IndexOf("¢")
-                                                        st1 = Left(st, iz)
+                                                        st1 = Strings.Left(st, iz)
                                                         st2 = ""
                                                         For j = 1 To st1.Length + 2
                                                             st2 = st2 + " "
@@ -339,23 +339,23 @@ Public Class Form73
                                                     Else
                                                         ' Stacks "+" 10 px above "-" to form a plus-minus
                                                         ' sign 17 px wide.
-                                                        If Left(st, 1) = "Æ" Then
+                                                        If Strings.Left(st, 1) = "Æ" Then
                                                             g.DrawString("+", fonttype1, Brushes.Black, iix + x + 3, iiy - 2)
                                                             g.DrawString("-", fonttype1, Brushes.Black, iix + x + 3, iiy + 8)
                                                             x = x + 17
                                                             z = z + 1
                                                         Else
-                                                            If Left(st, 1) = "^" Then
+                                                            If Strings.Left(st, 1) = "^" Then
                                                                 g.DrawString("2", fonttype2, Brushes.Black, iix + x + 3, iiy)
                                                                 x = x + 12
                                                                 z = z + 1
                                                             Else
-                                                                If Left(st, 1) = "Ò" Then
+                                                                If Strings.Left(st, 1) = "Ò" Then
                                                                     g.DrawString("2", fonttype2, Brushes.Black, iix + x + 3, iiy - 12)
                                                                     x = x + 12
                                                                     z = z + 1
                                                                 Else
-                                                                    If Left(st, 1) = "Ó" Then
+                                                                    If Strings.Left(st, 1) = "Ó" Then
                                                                         g.DrawString("3", fonttype2, Brushes.Black, iix + x + 3, iiy - 12)
                                                                         x = x + 12
                                                                         z = z + 1
@@ -367,14 +367,14 @@ Public Class Form73
                                                                         ' st2 the denominator. The trailing spaces appended
                                                                         ' on each cut keep enough characters for the
                                                                         ' remaining passes.
-                                                                        If Left(st, 1) = "#" Then
+                                                                        If Strings.Left(st, 1) = "#" Then
 
                                                                             st = st.Remove(0, 1) + "  "
                                                                             iz = st.IndexOf("/")
-                                                                            st1 = Left(st, iz)
+                                                                            st1 = Strings.Left(st, iz)
                                                                             st = st.Remove(0, iz + 1) + "                   　  "
                                                                             iz = st.IndexOf("#")
-                                                                            st2 = Left(st, iz)
+                                                                            st2 = Strings.Left(st, iz)
                                                                             st = st.Remove(0, iz) + "                    　 " '先頭～「#」を削除 
 
                                                                             x = x + 2
@@ -618,12 +618,12 @@ Public Class Form73
                                                                             ' 1 unit of z, and a 2-byte character advances 28 px
                                                                             ' and 2 units. Within the multi-byte case, "°"
                                                                             ' advances only 12 px.
-                                                                            g.DrawString(Left(st, 1), fonttype1, Brushes.Black, iix + x, iiy)
-                                                                            If Left(st, 1).Length = LenB(Left(st, 1)) Then
+                                                                            g.DrawString(Strings.Left(st, 1), fonttype1, Brushes.Black, iix + x, iiy)
+                                                                            If Strings.Left(st, 1).Length = LenB(Strings.Left(st, 1)) Then
                                                                                 x = x + 14
                                                                                 z = z + 1
                                                                             Else
-                                                                                If Left(st, 1) = "°" Then
+                                                                                If Strings.Left(st, 1) = "°" Then
                                                                                     x = x + 12
                                                                                 Else
                                                                                     x = x + 28
@@ -726,32 +726,32 @@ Public Class Form73
         x = 0
         z = 0
         For i = 1 To st.Length
-            If Left(st, 1) = "Þ" Then
+            If Strings.Left(st, 1) = "Þ" Then
                 muki = True
             Else
-                If Left(st, 1) = "Ý" Then
+                If Strings.Left(st, 1) = "Ý" Then
                     muki = False
                 Else
-                    If Left(st, 1) >= "a" And Left(st, i) < "{" Then
-                        g.DrawString(Left(st, 1), fntl2, Brushes.Black, iix + x, iiy - 6 + typekippp)
-                        If Left(st, 1) = "m" Or Left(st, 1) = "w" Then
+                    If Strings.Left(st, 1) >= "a" And Strings.Left(st, i) < "{" Then
+                        g.DrawString(Strings.Left(st, 1), fntl2, Brushes.Black, iix + x, iiy - 6 + typekippp)
+                        If Strings.Left(st, 1) = "m" Or Strings.Left(st, 1) = "w" Then
                             x = x + typeshita
                         Else
                             x = x + typekip
                         End If
                         z = z + 1
                     Else
-                        If Left(st, 1) = "~" Then
+                        If Strings.Left(st, 1) = "~" Then
                             g.DrawString("3", fntt, Brushes.Black, iix + x + 3, iiy + 1)
                             x = x + typepoint2
                             z = z + 1
                         Else
-                            If Left(st, 1) = "¡" Then
+                            If Strings.Left(st, 1) = "¡" Then
                                 g.DrawString("4", fntt, Brushes.Black, iix + x + 3, iiy + 1)
                                 x = x + typepoint2
                                 z = z + 1
                             Else
-                                If Left(st, 1) = "Í" Then
+                                If Strings.Left(st, 1) = "Í" Then
                                     g1.FillRectangle(Brushes.White, 0, 0, 50, 100)
                                     g1.DrawString("(", fntl, Brushes.Black, -7, 0)
                                     ' "(", ")" and "{" are stretched to 210 px tall here, while
@@ -761,31 +761,31 @@ Public Class Form73
                                     x = x + typepoint1
                                     z = z + 1
                                 Else
-                                    If Left(st, 1) = "Ì" Then
+                                    If Strings.Left(st, 1) = "Ì" Then
                                         g1.FillRectangle(Brushes.White, 0, 0, 50, 100)
                                         g1.DrawString(")", fntl, Brushes.Black, -4, 0)
                                         g.DrawImage(img1, iix + x + 3, iiy - 12, 50, 210)
                                         x = x + typekipiuwa - 5 + 3
                                         z = z + 1
                                     Else
-                                        If Left(st, 1) = "Ú" Then
+                                        If Strings.Left(st, 1) = "Ú" Then
                                             g1.FillRectangle(Brushes.White, 0, 0, 50, 100)
                                             g1.DrawString("{", fntl, Brushes.Black, -7, 0)
                                             g.DrawImage(img1, iix + x + 5, iiy - 12, 50, 210)
                                             x = x + typepoint1
                                             z = z + 1
                                         Else
-                                            If Left(st, 1) = "Ù" Then
+                                            If Strings.Left(st, 1) = "Ù" Then
                                                 g1.FillRectangle(Brushes.White, 0, 0, 50, 100)
                                                 g1.DrawString("}", fntl, Brushes.Black, -4, 0)
                                                 g.DrawImage(img1, iix + x + 3, iiy - 12, 50, 200)
                                                 x = x + typekipiuwa - 5 + 3
                                                 z = z + 1
                                             Else
-                                                If Left(st, 1) = "&" Then
+                                                If Strings.Left(st, 1) = "&" Then
                                                     st = st.Remove(0, 1) + "   "
                                                     iz = st.IndexOf("&")
-                                                    st1 = Left(st, iz)
+                                                    st1 = Strings.Left(st, iz)
                                                     st2 = ""
                                                     For j = 1 To st1.Length + 2
                                                         st2 = st2 + " "
@@ -798,10 +798,10 @@ Public Class Form73
                                                     z = z + st1.Length + 1
                                                     g.DrawLine(pen1b, iix + x - st1.Length * 12, iiy + 0, iix + x, iiy + 0)
                                                 Else
-                                                    If Left(st, 1) = "@" Then
+                                                    If Strings.Left(st, 1) = "@" Then
                                                         st = st.Remove(0, 1) + "   "
                                                         iz = st.IndexOf("@")
-                                                        st1 = Left(st, iz)
+                                                        st1 = Strings.Left(st, iz)
                                                         st2 = ""
                                                         For j = 1 To st1.Length + 2
                                                             st2 = st2 + " "
@@ -812,10 +812,10 @@ Public Class Form73
                                                         x = x + st1.Length * typeaue
                                                         z = z + st1.Length
                                                     Else
-                                                        If Left(st, 1) = "¢" Then
+                                                        If Strings.Left(st, 1) = "¢" Then
                                                             st = st.Remove(0, 1) + "   "
                                                             iz = st.IndexOf("¢")
-                                                            st1 = Left(st, iz)
+                                                            st1 = Strings.Left(st, iz)
                                                             st2 = ""
                                                             For j = 1 To st1.Length + 2
                                                                 st2 = st2 + " "
@@ -827,35 +827,35 @@ Public Class Form73
                                                             z = z + st1.Length
                                                             g.DrawArc(pen1b, x - st1.Length * 8 - 8, iiy - 2, 24, 10, 185, 170)
                                                         Else
-                                                            If Left(st, 1) = "Æ" Then
+                                                            If Strings.Left(st, 1) = "Æ" Then
                                                                 g.DrawString("+", fntl, Brushes.Black, iix + x + 3, iiy - 2)
                                                                 g.DrawString("-", fntl, Brushes.Black, iix + x + 3, iiy + 8)
                                                                 x = x + 17
                                                                 z = z + 1
                                                             Else
-                                                                If Left(st, 1) = "^" Then
+                                                                If Strings.Left(st, 1) = "^" Then
                                                                     g.DrawString("2", fntt, Brushes.Black, iix + x + 3, iiy + 1)
                                                                     x = x + typepoint2
                                                                     z = z + 1
                                                                 Else
-                                                                    If Left(st, 1) = "Ò" Then
+                                                                    If Strings.Left(st, 1) = "Ò" Then
                                                                         g.DrawString("2", fntt, Brushes.Black, iix + x + 3, iiy - 12)
                                                                         x = x + 12
                                                                         z = z + 1
                                                                     Else
-                                                                        If Left(st, 1) = "Ó" Then
+                                                                        If Strings.Left(st, 1) = "Ó" Then
                                                                             g.DrawString("3", fntt, Brushes.Black, iix + x + 3, iiy - 12)
                                                                             x = x + 12
                                                                             z = z + 1
                                                                         Else
-                                                                            If Left(st, 1) = "#" Then
+                                                                            If Strings.Left(st, 1) = "#" Then
 
                                                                                 st = st.Remove(0, 1) + "  "
                                                                                 iz = st.IndexOf("/")
-                                                                                st1 = Left(st, iz)
+                                                                                st1 = Strings.Left(st, iz)
                                                                                 st = st.Remove(0, iz + 1) + "                   　  "
                                                                                 iz = st.IndexOf("#")
-                                                                                st2 = Left(st, iz)
+                                                                                st2 = Strings.Left(st, iz)
                                                                                 st = st.Remove(0, iz) + "                    　 " '先頭～「#」を削除 
 
                                                                                 x = x + 2
@@ -1034,12 +1034,12 @@ Public Class Form73
                                                                                 End If
 
                                                                             Else
-                                                                                g.DrawString(Left(st, 1), fntl, Brushes.Black, iix + x, iiy)
-                                                                                If Left(st, 1).Length = LenB(Left(st, 1)) Then
+                                                                                g.DrawString(Strings.Left(st, 1), fntl, Brushes.Black, iix + x, iiy)
+                                                                                If Strings.Left(st, 1).Length = LenB(Strings.Left(st, 1)) Then
                                                                                     x = x + typekipiuwa
                                                                                     z = z + 1
                                                                                 Else
-                                                                                    If Left(st, 1) = "°" Then
+                                                                                    If Strings.Left(st, 1) = "°" Then
                                                                                         x = x + 12
                                                                                     Else
                                                                                         x = x + typekipishita
@@ -1104,52 +1104,52 @@ Public Class Form73
         ' Pass count is fixed at the entry length, as in gyou2, so the padding rules for paired
         ' markers still apply.
         For i = 1 To st.Length
-            If Left(st, 1) >= "a" And Left(st, i) <= "z" Then
-                g3.DrawString(Left(st, 1), fonttype3, Brushes.Black, iix + x, iiy - 6 + 2)
-                If Left(st, 1) = "m" Or Left(st, 1) = "w" Then
+            If Strings.Left(st, 1) >= "a" And Strings.Left(st, i) <= "z" Then
+                g3.DrawString(Strings.Left(st, 1), fonttype3, Brushes.Black, iix + x, iiy - 6 + 2)
+                If Strings.Left(st, 1) = "m" Or Strings.Left(st, 1) = "w" Then
                     x = x + 22
                 Else
                     x = x + 15
                 End If
                 z = z + 1
             Else
-                If Left(st, 1) = "~" Then
+                If Strings.Left(st, 1) = "~" Then
                     g3.DrawString("3", fonttype2, Brushes.Black, iix + x + 3, iiy)
                     x = x + 12
                     z = z + 1
                 Else
-                    If Left(st, 1) = "Í" Then
+                    If Strings.Left(st, 1) = "Í" Then
                         g.FillRectangle(Brushes.White, 0, 0, 50, 100)
                         g.DrawString("(", fonttype1, Brushes.Black, -7, 0)
                         g3.DrawImage(img, iix + x + 5, iiy - 12, 50, 200)
                         x = x + 11
                         z = z + 1
                     Else
-                        If Left(st, 1) = "Ì" Then
+                        If Strings.Left(st, 1) = "Ì" Then
                             g.FillRectangle(Brushes.White, 0, 0, 50, 100)
                             g.DrawString(")", fonttype1, Brushes.Black, -4, 0)
                             g3.DrawImage(img, iix + x + 3, iiy - 12, 50, 200)
                             x = x + 14 - 5 + 3
                             z = z + 1
                         Else
-                            If Left(st, 1) = "Ú" Then
+                            If Strings.Left(st, 1) = "Ú" Then
                                 g.FillRectangle(Brushes.White, 0, 0, 50, 100)
                                 g.DrawString("{", fonttype1, Brushes.Black, -7, 0)
                                 g3.DrawImage(img, iix + x + 5, iiy - 12, 50, 200)
                                 x = x + 11
                                 z = z + 1
                             Else
-                                If Left(st, 1) = "Ù" Then
+                                If Strings.Left(st, 1) = "Ù" Then
                                     g.FillRectangle(Brushes.White, 0, 0, 50, 100)
                                     g.DrawString("}", fonttype1, Brushes.Black, -4, 0)
                                     g3.DrawImage(img, iix + x + 3, iiy - 12, 50, 200)
                                     x = x + 14 - 5 + 3
                                     z = z + 1
                                 Else
-                                    If Left(st, 1) = "&" Then
+                                    If Strings.Left(st, 1) = "&" Then
                                         st = st.Remove(0, 1) + "   "
                                         iz = st.IndexOf("&")
-                                        st1 = Left(st, iz)
+                                        st1 = Strings.Left(st, iz)
                                         st2 = ""
                                         For j = 1 To st1.Length + 2
                                             st2 = st2 + " "
@@ -1162,10 +1162,10 @@ Public Class Form73
                                         z = z + st1.Length + 1
                                         g3.DrawLine(pen1b, iix + x - st1.Length * 16, iiy + 1, iix + x, iiy + 1)
                                     Else
-                                        If Left(st, 1) = "@" Then
+                                        If Strings.Left(st, 1) = "@" Then
                                             st = st.Remove(0, 1) + "   "
                                             iz = st.IndexOf("@")
-                                            st1 = Left(st, iz)
+                                            st1 = Strings.Left(st, iz)
                                             st2 = ""
                                             For j = 1 To st1.Length + 2
                                                 st2 = st2 + " "
@@ -1176,10 +1176,10 @@ Public Class Form73
                                             x = x + st1.Length * 16
                                             z = z + st1.Length
                                         Else
-                                            If Left(st, 1) = "¢" Then
+                                            If Strings.Left(st, 1) = "¢" Then
                                                 st = st.Remove(0, 1) + "   "
                                                 iz = st.IndexOf("¢")
-                                                st1 = Left(st, iz)
+                                                st1 = Strings.Left(st, iz)
                                                 st2 = ""
                                                 For j = 1 To st1.Length + 2
                                                     st2 = st2 + " "
@@ -1191,35 +1191,35 @@ Public Class Form73
                                                 z = z + st1.Length
                                                 g3.DrawArc(pen1b, x - st1.Length * 8 - 8, iiy - 2, 24, 10, 185, 170)
                                             Else
-                                                If Left(st, 1) = "Æ" Then
+                                                If Strings.Left(st, 1) = "Æ" Then
                                                     g3.DrawString("+", fonttype1, Brushes.Black, iix + x + 3, iiy - 2)
                                                     g3.DrawString("-", fonttype1, Brushes.Black, iix + x + 3, iiy + 8)
                                                     x = x + 17
                                                     z = z + 1
                                                 Else
-                                                    If Left(st, 1) = "^" Then
+                                                    If Strings.Left(st, 1) = "^" Then
                                                         g3.DrawString("2", fonttype2, Brushes.Black, iix + x + 3, iiy)
                                                         x = x + 12
                                                         z = z + 1
                                                     Else
-                                                        If Left(st, 1) = "Ò" Then
+                                                        If Strings.Left(st, 1) = "Ò" Then
                                                             g3.DrawString("2", fonttype2, Brushes.Black, iix + x + 3, iiy - 12)
                                                             x = x + 12
                                                             z = z + 1
                                                         Else
-                                                            If Left(st, 1) = "Ó" Then
+                                                            If Strings.Left(st, 1) = "Ó" Then
                                                                 g3.DrawString("3", fonttype2, Brushes.Black, iix + x + 3, iiy - 12)
                                                                 x = x + 12
                                                                 z = z + 1
                                                             Else
-                                                                If Left(st, 1) = "#" Then
+                                                                If Strings.Left(st, 1) = "#" Then
 
                                                                     st = st.Remove(0, 1) + "  "
                                                                     iz = st.IndexOf("/")
-                                                                    st1 = Left(st, iz)
+                                                                    st1 = Strings.Left(st, iz)
                                                                     st = st.Remove(0, iz + 1) + "                   　  "
                                                                     iz = st.IndexOf("#")
-                                                                    st2 = Left(st, iz)
+                                                                    st2 = Strings.Left(st, iz)
                                                                     st = st.Remove(0, iz) + "                    　 " '先頭～「#」を削除 
 
                                                                     x = x + 2
@@ -1357,12 +1357,12 @@ Public Class Form73
                                                                         End If
                                                                     End If
                                                                 Else
-                                                                    g3.DrawString(Left(st, 1), fonttype1, Brushes.Black, iix + x, iiy)
-                                                                    If Left(st, 1).Length = LenB(Left(st, 1)) Then
+                                                                    g3.DrawString(Strings.Left(st, 1), fonttype1, Brushes.Black, iix + x, iiy)
+                                                                    If Strings.Left(st, 1).Length = LenB(Strings.Left(st, 1)) Then
                                                                         x = x + 14
                                                                         z = z + 1
                                                                     Else
-                                                                        If Left(st, 1) = "°" Then
+                                                                        If Strings.Left(st, 1) = "°" Then
                                                                             x = x + 12
                                                                         Else
                                                                             x = x + 28

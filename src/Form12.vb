@@ -57,10 +57,10 @@ Public Class Form12
     Dim pen1r As New Pen(Color.Red, 1)
     Dim rnd As New Random
     ''' <summary>
-    ''' Index layout as used in Form12_Load: moniti(1..6) is the y of each problem text and
+    ''' Index layout of the copied data: moniti(1..6) is the y of each problem text and
     ''' moniti(31..36) the y of its equation block. monkotas(1..6) and (11..16) hold the two
     ''' equations, and (21..26) and (31..36) the two answer parts. mondai(1..6) holds the problem
-    ''' texts, and a non-empty mondai(21..26) turns its answer on. Index 0 is never used.
+    ''' texts. Index 0 is never used.
     ''' </summary>
     Public moniti(100) As Integer
     Public monkotas(100) As String
@@ -1547,7 +1547,7 @@ Public Class Form12
     End Sub
 
     ''' <summary>
-    ''' Builds the answer sheet from Form11's data: six problem panels on img, then the reduced
+    ''' Builds the problem sheet from Form11's data: six problem panels on img, then the reduced
     ''' preview.
     ''' </summary>
     Private Sub Form12_Load(sender As Object, e As EventArgs) Handles MyBase.Load
@@ -1615,27 +1615,9 @@ Public Class Form12
             ' With su = 20, lines wrap at 40 units or 540 px. Starting at xx+20, the text stays
             ' inside the 653 px panel apart from a trailing punctuation mark.
             gyou2(20 + xx, moniti(i) + yy, mondai(i), 20)
-            ' Problem texts of 230 characters or more get no equation block.
-            If mondai(i).Length < 230 Then
-                ' gkakko subtracts 10 and 13, so the brace's top-left lands at (xx+47,
-                ' moniti(i+30)+yy). Its 150 px height covers both equation lines below.
-                gkakko(7 + xx + 50, moniti(i + 30) + yy + 13, 150)
-                ' The two equations are 60 px apart, each starting 50 px further right than the
-                ' problem text.
-                gyou2(20 + xx + 50, moniti(i + 30) + yy, monkotas(i), 18)
-                gyou2(20 + xx + 50, moniti(i + 30) + yy + 60, monkotas(i + 10), 18)
-            Else
-
-            End If
-
             ' The answer line is fixed at 590 px into the panel, whatever the length of the text
             ' above it.
             gyou2(100 + xx, 590 + yy, "答え．", 18)
-            ' The answers are drawn only when mondai(i+20) is non-empty, as two parts joined by
-            ' ",".
-            If mondai(i + 20) <> "" Then
-                gyou2(170 + xx, 590 + yy, monkotas(i + 20) + "," + monkotas(i + 30), 18)
-            End If
         Next
 
         ' Divider between the two columns, 3 px left of where the right column starts.

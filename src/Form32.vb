@@ -88,7 +88,7 @@ Public Class Form32
     Public moniti(100) As Integer  '問題文の位置
     ''' <summary>
     ''' For problem k, entries k and k + 10 are the two lines set beside the brace, and k + 20 and k
-    ''' + 30 are printed on the answer line.
+    ''' + 30 are the answer parts.
     ''' </summary>
     Public monkotas(100) As String '子の文章
     ''' <summary>
@@ -1253,23 +1253,8 @@ Public Class Form32
             If mondai(k + 10) <> "" And moniti(k + 10) <> 0 Then gyou2(20 + xx, moniti(k + 10) + yy, mondai(k + 10), 20)
             If mondai(k + 20) <> "" And moniti(k + 20) <> 0 Then gyou2(20 + xx, moniti(k + 20) + yy, mondai(k + 20), 20)
             If mondai(k + 30) <> "" And moniti(k + 40) <> 0 Then gyou2(20 + xx, moniti(k + 40) + yy, mondai(k + 30), 20)
-            ' Text shorter than 230 characters gets the bracketed pair: a 150 px brace 57 px into
-            ' the cell, then monkotas(k) and monkotas(k + 10) 60 px apart at moniti(k + 30). They
-            ' wrap at su = 18, which is 36 units or 486 px. Both entries must be set, since gyou2
-            ' reads st.Length.
-            If mondai(k).Length < 230 Then
-                gkakko(7 + xx + 50, moniti(k + 30) + yy + 13, 150)
-                gyou2(20 + xx + 50, moniti(k + 30) + yy, monkotas(k), 18)
-                gyou2(20 + xx + 50, moniti(k + 30) + yy + 60, monkotas(k + 10), 18)
-            Else
-
-            End If
-            ' The answer line sits 590 px down each cell. The two answers are joined by a comma
-            ' and printed only when mondai(k + 20) is not empty.
+            ' The answer line sits 590 px down each cell.
             gyou2(100 + xx, 590 + yy, "答え．", 18)
-            If mondai(k + 20) <> "" Then
-                gyou2(170 + xx, 590 + yy, monkotas(k + 20) + "," + monkotas(k + 30), 18)
-            End If
 
         Next
 

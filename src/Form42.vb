@@ -1203,20 +1203,8 @@ Public Class Form42
             If mondai(i + 30) <> "" And moniti(i + 40) <> 0 Then
                 gyou2(20 + x, moniti(i + 40) + y, mondai(i + 30), 20)
             End If
-            ' When the problem text is under 230 characters, monkotas(i) and monkotas(i+10) are
-            ' drawn 60 px apart beside a brace at moniti(i+30), wrapping at 18 units.
-            If mondai(i).Length < 230 Then
-                gkakko(7 + x + 50, moniti(i + 30) + y + 13, 150)
-                gyou2(20 + x + 50, moniti(i + 30) + y, monkotas(i), 18)
-                gyou2(20 + x + 50, moniti(i + 30) + y + 60, monkotas(i + 10), 18)
-            End If
-
-            ' The answer line sits 590 px into every cell. monkotas(i+20) and monkotas(i+30) are
-            ' joined with a comma and shown only when mondai(i+20) is not empty.
+            ' The answer line sits 590 px into every cell.
             gyou2(100 + x, 590 + y, "答え．", 18)
-            If mondai(i + 20) <> "" Then
-                gyou2(170 + x, 590 + y, monkotas(i + 20) & "," & monkotas(i + 30), 18)
-            End If
         Next
         g.DrawLine(pen1b, 650, 50, 650, 1910)
         ' The finished page is scaled into canvas at 610x908 for display; printing uses img

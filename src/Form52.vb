@@ -74,7 +74,7 @@ Public Class Form52
     Public gc As Graphics = Graphics.FromImage(canvas)
     ''' <summary>
     ''' img is the full page at 1300×1935: two columns 653 px apart and three rows of 645 px (3 ×
-    ''' 645 = 1935). All answer text is drawn here through g.
+    ''' 645 = 1935). All sheet text is drawn here through g.
     ''' </summary>
     Dim img As New Bitmap(1300, 1935)
     Dim g As Graphics = Graphics.FromImage(img)
@@ -1312,7 +1312,7 @@ MessageBoxIcon.Information)
     Dim fonttype3 As Font
     Public za(100) As String
     ''' <summary>
-    ''' Builds the whole answer sheet at load time: six problems on a 2 × 3 grid, then a scaled copy
+    ''' Builds the whole problem sheet at load time: six problems on a 2 × 3 grid, then a scaled copy
     ''' for the preview.
     ''' </summary>
     Private Sub Form52_Load(sender As Object, e As EventArgs) Handles MyBase.Load
@@ -1372,8 +1372,7 @@ MessageBoxIcon.Information)
             If mondai(n5 + 40) = "kakko" Then
                 gkakko(200 + m4, 10 + m5, 150)
             End If
-            ' su = 20 wraps text at 40 half-width columns or 540 px; the equation lines use su - 2
-            ' = 18, that is 36 columns or 486 px.
+            ' su = 20 wraps text at 40 half-width columns or 540 px.
             Const su As Integer = 20
             ' An extra text line is drawn only when its text is non-empty and its y is non-zero; a
             ' y of 0 means no line. In VB comparison a Nothing string equals "", so unset entries
@@ -1390,35 +1389,15 @@ MessageBoxIcon.Information)
                 gyou2(20 + m4, moniti(n5 + 40) + m5, mondai(n5 + 30), su)
             End If
             ' mondai(n) must not be Nothing, since .Length is read directly. Text under 230
-            ' characters uses gyou2 and puts the equation pair at moniti(n + 30); longer text uses
-            ' the denser gyou3 with su = 24 and puts the pair at the fixed y 400.
+            ' characters uses gyou2; longer text uses the denser gyou3 with su = 24.
             If mondai(n5).Length < 230 Then
                 gyou2(20 + m4, moniti(n5) + m5, mondai(n5), su)
-                ' The 150 px brace spans both equation lines, which are 60 px apart; monkotas(n)
-                ' is the upper line and monkotas(n + 10) the lower.
-                gkakko(7 + m4 + 50, moniti(n5 + 30) + m5 + 13, 150)
-                gyou2(20 + m4 + 50, moniti(n5 + 30) + m5, monkotas(n5), su - 2)
-                gyou2(20 + m4 + 50, moniti(n5 + 30) + m5 + 60, monkotas(n5 + 10), su - 2)
-
             Else
                 gyou3(20 + m4, moniti(n5) + m5, mondai(n5), su + 4)
-                gkakko(7 + m4 + 50, 400 + m5 + 13, 150)
-                gyou2(20 + m4 + 50, 400 + m5, monkotas(n5), su - 2)
-                gyou2(20 + m4 + 50, 400 + m5 + 60, monkotas(n5 + 10), su - 2)
             End If
 
-            ' The line starting with または is added only when both its text and its y are set.
-            If monkotas(n5 + 50) <> "" And moniti(n5 + 50) <> 0 Then
-                gyou2(20 + m4 + 50, moniti(n5 + 50) + m5, "または " + monkotas(n5 + 50), su - 2)
-            End If
-
-            ' The answer line sits at a fixed y of 590 in each cell; monkotas(n + 20) and
-            ' monkotas(n + 30), joined by a comma, follow it only when mondai(n + 20) is
-            ' non-empty.
+            ' The answer line sits at a fixed y of 590 in each cell.
             gyou2(100 + m4, 590 + m5, "答え．", su - 2)
-            If mondai(n5 + 20) <> "" Then
-                gyou2(170 + m4, 590 + m5, monkotas(n5 + 20) + "," + monkotas(n5 + 30), su - 2)
-            End If
         Next n5
 
         ' This vertical rule at x = 650 separates the columns, in the gap before the right column

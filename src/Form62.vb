@@ -33,7 +33,7 @@ Public Class Form62
         End If
     End Function
     ''' <summary>
-    ''' Prints the answer sheet. A new PrintDocument is made on each click and both dialogs are
+    ''' Prints the problem sheet. A new PrintDocument is made on each click and both dialogs are
     ''' given it. Nothing prints unless both dialogs return OK.
     ''' </summary>
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
@@ -166,8 +166,8 @@ Public Class Form62
         g3.DrawImage(img, xx - 10, yy - 13, 30, bai)
     End Sub
     ''' <summary>
-    ''' Same brace, drawn onto the answer sheet g. With bai = 150 the 60 px glyph is stretched 2.5
-    ''' times, the height Form62_Load uses for two equations 60 px apart.
+    ''' Same brace, drawn onto the problem sheet g. With bai = 150 the 60 px glyph is stretched 2.5
+    ''' times.
     ''' </summary>
     Public Sub gkakko(ByVal xx As Integer, ByVal yy As Integer, ByVal bai As Integer)
         Dim kimg As New Bitmap(30, 60)
@@ -178,7 +178,7 @@ Public Class Form62
     End Sub
 
     ''' <summary>
-    ''' Draws one marked-up text onto the answer sheet (g), starting at (xx, yy + 12) and wrapping
+    ''' Draws one marked-up text onto the problem sheet (g), starting at (xx, yy + 12) and wrapping
     ''' as it goes; su sets the line length. Lowercase letters use fonttype3, small digits fonttype2
     ''' and everything else fonttype1, so Form62_Load must set these before the first call. st must
     ''' not be Nothing.
@@ -1538,45 +1538,18 @@ Public Class Form62
             If mondai(i + 20) <> "" And moniti(i + 20) <> 0 Then gyou2(20 + picx, moniti(i + 20) + picy, mondai(i + 20), 20)
             If mondai(i + 30) <> "" And moniti(i + 40) <> 0 Then gyou2(20 + picx, moniti(i + 40) + picy, mondai(i + 30), 20)
 
-            ' A monkotas(i) of exactly one space selects the plain layout: three short lines (su =
-            ' 10) from slots i + 10, i + 40 and i + 50, spaced 40 px apart. Any other value, ""
-            ' included, draws the braced system.
+            ' A monkotas(i) of exactly one space marks the plain layout, where a long problem text
+            ' is not drawn. Any other value, "" included, draws the text; a long one is wrapped at
+            ' 24 units in gyou3's smaller fonts.
             If monkotas(i) <> " " Then
                 If mondai(i).Length < 230 Then
                     gyou2(20 + picx, moniti(i) + picy, mondai(i), 20)
-                    ' The brace starts 50 px right of the text and 13 px below the first equation.
-                    ' The second equation is 60 px below the first.
-                    gkakko(7 + picx + 50, moniti(i + 30) + picy + 13, 150)
-                    gyou2(20 + picx + 50, moniti(i + 30) + picy, monkotas(i), 18)
-                    gyou2(20 + picx + 50, moniti(i + 30) + picy + 60, monkotas(i + 10), 18)
                 Else
-                    ' A long problem is wrapped at 24 units in gyou3's smaller fonts. Its system
-                    ' is placed at a fixed y of 400 in the cell rather than at moniti(i + 30).
                     gyou3(20 + picx, moniti(i) + picy, mondai(i), 24)
-                    gkakko(7 + picx + 50, 400 + picy + 13, 150)
-                    gyou2(20 + picx + 50, 400 + picy, monkotas(i), 18)
-                    gyou2(20 + picx + 50, 400 + picy + 60, monkotas(i + 10), 18)
                 End If
-                ' A second solution, when present, is prefixed with "または " and drawn at its own y
-                ' offset.
-                If monkotas(i + 50) <> "" And moniti(i + 50) <> 0 Then gyou2(20 + picx + 50, moniti(i + 50) + picy, "または " + monkotas(i + 50), 18)
-            Else
-                gyou2(20 + picx + 50, moniti(i + 30) + picy, monkotas(i + 10), 10)
-                gyou2(20 + picx + 50, moniti(i + 30) + picy + 40, monkotas(i + 40), 10)
-                gyou2(20 + picx + 50, moniti(i + 30) + picy + 80, monkotas(i + 50), 10)
             End If
-            ' The answer line sits at y 590 in each cell, with the label at x 100 and the answer
-            ' from x 170.
+            ' The answer line sits at y 590 in each cell, with the label at x 100.
             gyou2(100 + picx, 590 + picy, "答え．", 18)
-            ' The answer is drawn only when mondai(i + 20) is set. It is monkotas(i + 30) alone,
-            ' or monkotas(i + 20) and monkotas(i + 30) joined by a comma.
-            If mondai(i + 20) <> "" Then
-                If monkotas(i + 20) = "" Then
-                    gyou2(170 + picx, 590 + picy, monkotas(i + 30), 18)
-                Else
-                    gyou2(170 + picx, 590 + picy, monkotas(i + 20) + "," + monkotas(i + 30), 18)
-                End If
-            End If
         Next
 
         ' Divider between the columns, just left of the second column at x 653.

@@ -7,7 +7,7 @@ Public Class Form72
     Public gc As Graphics = Graphics.FromImage(canvas)
 
     ''' <summary>
-    ''' Master answer sheet. Every cell is drawn here at full size, and both printing and the
+    ''' Master problem sheet. Every cell is drawn here at full size, and both printing and the
     ''' preview read from it.
     ''' </summary>
     Dim img As New Bitmap(1300, 1935) '描画先とするImageオブジェクトを作成する
@@ -1491,8 +1491,8 @@ Public Class Form72
                 gkakko(200 + xxx, 10 + yyy, 150)
             End If
             ' Problem text shorter than 230 characters is drawn here with gyou2 at 20 full-width
-            ' characters per row. Longer text is drawn only by the gyou3 call in the solution
-            ' branch.
+            ' characters per row. Longer text is drawn only by the gyou3 call in the branch
+            ' below.
             If mondai(i).Length < 230 Then
                 gyou2(20 + xxx, moniti(i) + yyy, mondai(i), 20)
             End If
@@ -1508,66 +1508,18 @@ Public Class Form72
                 gyou2(20 + xxx, moniti(i + 40) + yyy, mondai(i + 30), 20)
             End If
 
-            ' A single space in monkotas(i) selects the three-row layout below. Any other value,
-            ' including an empty string, selects the two-row braced system.
+            ' A single space in monkotas(i) marks the three-row layout, where a long problem text
+            ' is not drawn. Any other value, including an empty string, draws the text.
             If monkotas(i) <> " " Then
                 If mondai(i).Length < 230 Then
                     gyou2(20 + xxx, moniti(i) + yyy, mondai(i), 20)
-                    ' Two-row system: a 150 px brace at x + 57, with rows 60 px apart starting at
-                    ' moniti(i + 30). For long problems the rows use the fixed y 400 instead.
-                    gkakko(7 + xxx + 50, moniti(i + 30) + yyy + 13, 150)
-                    gyou2(20 + xxx + 50, moniti(i + 30) + yyy, monkotas(i), 18)
-                    gyou2(20 + xxx + 50, moniti(i + 30) + yyy + 60, monkotas(i + 10), 18)
                 Else
                     ' Long problems use the bold renderer at 24 full-width characters per row.
                     gyou3(20 + xxx, moniti(i) + yyy, mondai(i), 24)
-                    gkakko(7 + xxx + 50, 400 + yyy + 13, 150)
-                    gyou2(20 + xxx + 50, 400 + yyy, monkotas(i), 18)
-                    gyou2(20 + xxx + 50, 400 + yyy + 60, monkotas(i + 10), 18)
-                End If
-                ' The optional rows monkotas(i + 40) and (i + 50) sit at their own positions. When
-                ' only i + 50 is set, it is prefixed with "または ".
-                If monkotas(i + 50) <> "" And moniti(i + 50) <> 0 Then
-                    If monkotas(i + 40) <> "" And moniti(i + 40) <> 0 Then
-                        gyou2(20 + xxx + 50, moniti(i + 40) + yyy, monkotas(i + 40), 18)
-                        gyou2(20 + xxx + 50, moniti(i + 50) + yyy, monkotas(i + 50), 18)
-                    Else
-                        gyou2(20 + xxx + 50, moniti(i + 50) + yyy, "または " + monkotas(i + 50), 18)
-                    End If
-                End If
-            Else
-                ' Three-row layout. When monkotas(i + 60) and (i + 70) are both set, a 200 px
-                ' brace is drawn and rows from slots i + 10, i + 20 and i + 40 start at moniti(i +
-                ' 50). Otherwise slots i + 10, i + 40 and i + 50 start at moniti(i + 30) without a
-                ' brace. Rows are 40 px apart and wrap at 10 full-width characters.
-                If monkotas(i + 70) <> "" And monkotas(i + 60) <> "" Then
-                    gkakko(7 + xxx + 50, moniti(i + 50) + yyy, 200)
-                    gyou2(20 + xxx + 50, moniti(i + 50) + yyy, monkotas(i + 10), 10)
-                    gyou2(20 + xxx + 50, moniti(i + 50) + yyy + 40, monkotas(i + 20), 10)
-                    gyou2(20 + xxx + 50, moniti(i + 50) + yyy + 80, monkotas(i + 40), 10)
-                Else
-                    gyou2(20 + xxx + 50, moniti(i + 30) + yyy, monkotas(i + 10), 10)
-                    gyou2(20 + xxx + 50, moniti(i + 30) + yyy + 40, monkotas(i + 40), 10)
-                    gyou2(20 + xxx + 50, moniti(i + 30) + yyy + 80, monkotas(i + 50), 10)
                 End If
             End If
-            ' The answer line sits at a fixed 590 px below the cell top, with the label at x 100
-            ' and the answer at x 170.
+            ' The answer line sits at a fixed 590 px below the cell top, with the label at x 100.
             gyou2(100 + xxx, 590 + yyy, "答え．", 18)
-            ' The answer is drawn only when mondai(i + 20) is set. It shows monkotas(i + 30) alone
-            ' when i + 20 is empty. Otherwise it joins i + 50, i + 60 and i + 70 with commas when
-            ' i + 60 is set, and i + 20 and i + 30 in the remaining case.
-            If mondai(i + 20) <> "" Then
-                If monkotas(i + 20) = "" Then
-                    gyou2(170 + xxx, 590 + yyy, monkotas(i + 30), 18)
-                Else
-                    If monkotas(i + 60) <> "" And monkotas(i + 60) <> "" Then
-                        gyou2(170 + xxx, 590 + yyy, monkotas(i + 50) + "," + monkotas(i + 60) + "," + monkotas(i + 70), 18)
-                    Else
-                        gyou2(170 + xxx, 590 + yyy, monkotas(i + 20) + "," + monkotas(i + 30), 18)
-                    End If
-                End If
-            End If
         Next
         ' The vertical rule at x 650 separates the columns, since the right column starts at 653.
         ' It runs from y 50 to 1910.

@@ -87,7 +87,7 @@ Public Class Form32
 
     Public moniti(100) As Integer  '問題文の位置
     ''' <summary>
-    ''' For problem k, entries k and k + 10 are the two lines set beside the brace, and k + 20 and k
+    ''' For problem k, entries k and k + 10 are the two equations, and k + 20 and k
     ''' + 30 are the answer parts.
     ''' </summary>
     Public monkotas(100) As String '子の文章

@@ -1528,8 +1528,8 @@ Public Class Form62
             If mondai(i + 40) = "kakko" Then
                 gkakko(200 + picx, 10 + picy, 150)
             End If
-            ' Problem text of 230 characters or more is skipped here and drawn by gyou3 in the
-            ' braced layout below. mondai(i) must not be Nothing, because .Length is read
+            ' Problem text of 230 characters or more is skipped here and drawn by gyou3
+            ' below. mondai(i) must not be Nothing, because .Length is read
             ' directly.
             If mondai(i).Length < 230 Then gyou2(20 + picx, moniti(i) + picy, mondai(i), 20)
             ' Each extra line is drawn only when both its text and its y offset are set. The third

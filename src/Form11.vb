@@ -110,6 +110,8 @@ Public Class Form11
         gg.FillRectangle(Brushes.White, 0, 0, 30, 60)
         gg.DrawString("{", fntc, Brushes.Black, 0, 0)
         g3.DrawImage(gbcan, xx - 10, yy - 13, 30, bai)
+        gg.Dispose()
+        gbcan.Dispose()
     End Sub
     ''' <summary>
     ''' The same brace as kakko, drawn onto g instead of g3.
@@ -120,6 +122,8 @@ Public Class Form11
         gg.FillRectangle(Brushes.White, 0, 0, 30, 60)
         gg.DrawString("{", fntc, Brushes.Black, 0, 0)
         g.DrawImage(gbcan, xx - 10, yy - 13, 30, bai)
+        gg.Dispose()
+        gbcan.Dispose()
     End Sub
 
     ''' <summary>
@@ -266,7 +270,7 @@ Public Class Form11
                                                             g.DrawString(a1, fnt, Brushes.Black, xx + w + 3, yy)
                                                             w = w + a1.Length * 16
                                                             moji = moji + a1.Length
-                                                            g.DrawArc(pen1b, w - a1.Length * 8 - 8, yy - 2, 24, 10, 180 + 5, 170)
+                                                            g.DrawArc(pen1b, xx + w - a1.Length * 8 - 8, yy - 2, 24, 10, 180 + 5, 170)
                                                         Else
                                                             ' Stacks "+" over "-", 10 pixels apart.
                                                             If Strings.Left(st, 1) = "Æ" Then   '±
@@ -378,7 +382,7 @@ Public Class Form11
                                                                                             ' In this branch the overline starts at w10, just
                                                                                             ' after the √. It spans z10 characters, counted from
                                                                                             ' the √ to the end of the numerator.
-                                                                                            If a1.IndexOf("√") > 0 Then
+                                                                                            If a1.IndexOf("√") >= 0 Then
                                                                                                 g.DrawLine(pen1b, w10 + pw, yy - 11, w10 + pw + 15 * z10 - 7, yy - 11)
                                                                                             End If
 
@@ -563,6 +567,8 @@ Public Class Form11
             End If
             st = st.Remove(0, 1)
         Next
+        gg.Dispose()
+        gbcan.Dispose()
     End Sub
 
     ''' <summary>
@@ -671,7 +677,7 @@ Public Class Form11
                                                     g3.DrawString(a1, fnt, Brushes.Black, xx + w + 3, yy)
                                                     w = w + a1.Length * 16
                                                     moji = moji + a1.Length
-                                                    g3.DrawArc(pen1b, w - a1.Length * 8 - 8, yy - 2, 24, 10, 180 + 5, 170)
+                                                    g3.DrawArc(pen1b, xx + w - a1.Length * 8 - 8, yy - 2, 24, 10, 180 + 5, 170)
                                                 Else
                                                     If Strings.Left(st, 1) = "Æ" Then   '±
                                                         g3.DrawString("+", fnt, Brushes.Black, xx + w + 3, yy - 2)
@@ -724,7 +730,7 @@ Public Class Form11
                                                                                     w8 = 0
                                                                                     For j = 0 To a1.Length - 1 '分子
                                                                                         If a1.Substring(j, 1) = "√" Then  'もしrがあれば
-                                                                                            g3.DrawString("√", fnt, Brushes.Black, w4, yy - 12)
+                                                                                            g3.DrawString("√", fnt, Brushes.Black, w4 + pw, yy - 12)
                                                                                             w6 = w4 + 15 + 5
                                                                                             w4 = w4 + 15 + 2
                                                                                             w5 = 6
@@ -755,6 +761,14 @@ Public Class Form11
                                                                                             End If
                                                                                         End If
                                                                                     Next
+                                                                                    If w5 = 6 Then
+                                                                                        w7 = w4 + 5
+                                                                                        If w7 > w8 And w8 > 0 Then
+                                                                                            g3.DrawLine(pen1b, w6 + pw, yy - 11, w8 + pw, yy - 11)
+                                                                                        Else
+                                                                                            g3.DrawLine(pen1b, w6 + pw, yy - 11, w7 + pw, yy - 11)
+                                                                                        End If
+                                                                                    End If
                                                                                     For j = 0 To a2.Length - 1 '分母
                                                                                         If a2.Substring(j, 1) >= "a" And a2.Substring(j, 1) <= "z" Then  '分母が変数
                                                                                             g3.DrawString(a2.Substring(j, 1), fntcc, Brushes.Black, xx + w + 5 + 15 * j, 23 + yy - 12 - 5 + 2)
@@ -878,6 +892,8 @@ Public Class Form11
             End If
             st = st.Remove(0, 1)
         Next
+        gg.Dispose()
+        gbcan.Dispose()
     End Sub
 
     ''' <summary>
@@ -1676,6 +1692,7 @@ Public Class Form11
     ''' </summary>
     Private Sub Button7_Click(sender As Object, e As EventArgs) Handles Button7.Click
         g3.FillRectangle(Brushes.White, 0, 0, 230, 600)
+        If monst(2) Is Nothing Then Exit Sub
         ' su = 18 wraps at 36 units. The 486-pixel limit is wider than the 300-pixel img3.
         gyou23(0, 10, monst(2), 18)
 

@@ -93,6 +93,8 @@ Public Class Form21
 
         k2.DrawString("{", fntc, Brushes.Black, 0, 0)
         g3.DrawImage(k, xx - 10, yy - 13, 30, bai)
+        k2.Dispose()
+        k.Dispose()
     End Sub
 
 
@@ -106,6 +108,8 @@ Public Class Form21
 
         k2.DrawString("{", fntc, Brushes.Black, 0, 0)
         g.DrawImage(k, xx - 10, yy - 13, 30, bai)
+        k2.Dispose()
+        k.Dispose()
     End Sub
 
     ''' <summary>
@@ -238,7 +242,7 @@ Public Class Form21
                 Me.g.DrawString(dmoto, fnt, Brushes.Black, xx + n + 3, yy)
                 n = n + dmoto.Length * 16
                 n2 = n2 + dmoto.Length
-                Me.g.DrawArc(pen1b, n - dmoto.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
+                Me.g.DrawArc(pen1b, xx + n - dmoto.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
             ElseIf Strings.Left(st, 1) = "Æ" Then
                 ' Æ stacks + over − to form a plus-minus sign 17 px wide.
                 Me.g.DrawString("+", fnt, Brushes.Black, xx + n + 3, yy - 2)
@@ -326,7 +330,7 @@ Public Class Form21
                     Next
 
 
-                    If dmoto.IndexOf("√") > 0 Then
+                    If dmoto.IndexOf("√") >= 0 Then
                         Me.g.DrawLine(pen1b, d4 + a2, yy - 11, d4 + a2 + 15 * dmotomoto - 7, yy - 11)
                     End If
                     For z = 0 To dsaki.Length - 1
@@ -474,6 +478,8 @@ Public Class Form21
             st = st.Remove(0, 1)
 
         Next
+        g.Dispose()
+        ss.Dispose()
     End Sub
 
 
@@ -582,7 +588,7 @@ Public Class Form21
                 Me.g3.DrawString(dmoto, fnt, Brushes.Black, xx + n + 3, yy)
                 n = n + dmoto.Length * 16
                 n2 = n2 + dmoto.Length
-                Me.g3.DrawArc(pen1b, n - dmoto.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
+                Me.g3.DrawArc(pen1b, xx + n - dmoto.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
             ElseIf Strings.Left(st, 1) = "Æ" Then
                 Me.g3.DrawString("+", fnt, Brushes.Black, xx + n + 3, yy - 2)
                 Me.g3.DrawString("-", fnt, Brushes.Black, xx + n + 3, yy + 8)
@@ -631,7 +637,7 @@ Public Class Form21
 
                     For z = 0 To dmoto.Length - 1
                         If dmoto.Substring(z, 1) = "√" Then
-                            Me.g3.DrawString("√", fnt, Brushes.Black, a3, yy - 12)
+                            Me.g3.DrawString("√", fnt, Brushes.Black, a3 + a2, yy - 12)
 
                             dko = a3 + 15 + 5
                             a3 = a3 + 15 + 2
@@ -658,6 +664,14 @@ Public Class Form21
                             End If
                         End If
                     Next
+                    If dkou = 6 Then
+                        dkoend = a3 + 5
+                        If dkoend > dmotonumber And dmotonumber > 0 Then
+                            Me.g3.DrawLine(pen1b, dko + a2, yy - 11, dmotonumber + a2, yy - 11)
+                        Else
+                            Me.g3.DrawLine(pen1b, dko + a2, yy - 11, dkoend + a2, yy - 11)
+                        End If
+                    End If
 
                     For z = 0 To dsaki.Length - 1
                         If dsaki.Substring(z, 1) >= "a" And dsaki.Substring(z, 1) <= "z" Then
@@ -763,6 +777,8 @@ Public Class Form21
             End If
             st = st.Remove(0, 1)
         Next
+        g.Dispose()
+        ss.Dispose()
     End Sub
 
 
@@ -805,8 +821,9 @@ Public Class Form21
         ' a4 and a5 are multiples of a2 + a3, so both solutions divide exactly. Example: a2 = 6,
         ' a3 = 4 and multipliers 2 and 3 give a4 = 2000 and a5 = 30. Then a6 = (4·2000 + 3000)/10
         ' = 1100 and a7 = 900; check: 66 − 36 = 30.
-        a4 = (a2 + a3) * rnd.Next(1, 10) * 100 '両地区の人口
-        a5 = (a2 + a3) * rnd.Next(1, 11) '増えた人の合計
+        a1 = rnd.Next(1, 10)
+        a4 = (a2 + a3) * a1 * 100 '両地区の人口
+        a5 = (a2 + a3) * rnd.Next(1, Math.Min(11, a2 * a1)) '増えた人の合計
         ' x solves x + y = a4 and (a2/100)x − (a3/100)y = a5, which gives x = (a3·a4 + 100·a5)/(a2
         ' + a3) and y = a4 − x.
         a6 = (a3 * a4 + a5 * 100) / (a2 + a3)
@@ -841,8 +858,9 @@ Public Class Form21
         Do
             a3 = rnd.Next(2, 11)
         Loop While a2 = a3
-        a4 = (a2 + a3) * rnd.Next(1, 10) * 100 '両地区の人口
-        a5 = (a2 + a3) * rnd.Next(1, 11) '増えた人の合計
+        a1 = rnd.Next(1, 10)
+        a4 = (a2 + a3) * a1 * 100 '両地区の人口
+        a5 = (a2 + a3) * rnd.Next(1, Math.Min(11, a2 * a1)) '増えた人の合計
         a6 = (a3 * a4 + a5 * 100) / (a2 + a3)
         a7 = (a2 * a4 - a5 * 100) / (a2 + a3)
         ' This type asks for this year's populations, so the answers scale a6 by (100 + a2)/100
@@ -979,17 +997,17 @@ Public Class Form21
         a4 = (a2 / 6) * z2 / 10
         a5 = a3 + a4
         a6 = a1 + a2
-        ' a7 is 1 once the total a6 reaches 60 minutes, and the time text then reads in hours and
-        ' minutes, e.g. 78 min as 1時間18分.
+        ' a7 is the number of whole hours once the total a6 reaches 60 minutes, and the time text
+        ' then reads in hours and minutes, e.g. 78 min as 1時間18分.
         If a6 - 60 >= 0 Then
-            a7 = 1
+            a7 = a6 \ 60
         Else
             a7 = 0
         End If
         If a7 = 0 Then
             mondaist = a6.ToString & "分"
         Else
-            a8 = a6 - 60
+            a8 = a6 - 60 * a7
             If a8 = 0 Then
                 mondaist = a7.ToString & "時間"
             Else
@@ -1064,14 +1082,14 @@ Public Class Form21
         a5 = a3 + a4
         a6 = a1 + a2
         If a6 - 60 >= 0 Then
-            a7 = 1
+            a7 = a6 \ 60
         Else
             a7 = 0
         End If
         If a7 = 0 Then
             mondaist = a6.ToString & "分"
         Else
-            a8 = a6 - 60
+            a8 = a6 - 60 * a7
             If a8 = 0 Then
                 mondaist = a7.ToString & "時間"
             Else
@@ -1598,6 +1616,7 @@ Public Class Form21
 
     Private Sub Button7_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button7.Click
         g3.FillRectangle(Brushes.White, 0, 0, 115 * 2, 300 * 2)
+        If monst(2) Is Nothing Then Exit Sub
         gyou23(0, 10, monst(2), 18)
         ' The generators set monst(3) and monst(4) to a blank, not an empty string. So once a
         ' problem exists, both the equations and the answers are drawn.

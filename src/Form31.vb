@@ -138,6 +138,8 @@ Public Class Form31
         g5.DrawString("{", fntc, Brushes.Black, 0, 0)
         ' The -10 and -13 shifts line the glyph's ink up with the point passed in.
         g3.DrawImage(img5, xx - 10, yy - 13, 30, bai)
+        g5.Dispose()
+        img5.Dispose()
     End Sub
     ''' <summary>
     ''' Same as kakko, but it draws on the problem picture through g.
@@ -148,6 +150,8 @@ Public Class Form31
         g5.FillRectangle(Brushes.White, 0, 0, 30, 60)
         g5.DrawString("{", fntc, Brushes.Black, 0, 0)
         g.DrawImage(img5, xx - 10, yy - 13, 30, bai)
+        g5.Dispose()
+        img5.Dispose()
     End Sub
 
 
@@ -310,7 +314,7 @@ Public Class Form31
                                                             g.DrawString(a, fnt, Brushes.Black, xx + w + 3, yy)
                                                             w = w + a.Length * 16
                                                             x = x + a.Length
-                                                            g.DrawArc(pen1b, w - a.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
+                                                            g.DrawArc(pen1b, xx + w - a.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
 
                                                         Else
 
@@ -420,7 +424,7 @@ Public Class Form31
                                                                                                 End If
 
                                                                                             Next
-                                                                                            If a.IndexOf("√") > 0 Then
+                                                                                            If a.IndexOf("√") >= 0 Then
                                                                                                 ' The radical bar runs from just after the root sign
                                                                                                 ' over the rest of the numerator, at 15 px per
                                                                                                 ' character, less 7.
@@ -657,14 +661,15 @@ Public Class Form31
             st = st.Remove(0, 1)
 
         Next
+        g5.Dispose()
+        img5.Dispose()
 
 
     End Sub
 
     ''' <summary>
-    ''' Same layout as gyou2, but it draws on the answer picture through g3. The difference: a root
-    ''' sign in a shorter numerator draws no bar, and denominators read only letters, "^" and plain
-    ''' characters.
+    ''' Same layout as gyou2, but it draws on the answer picture through g3. The difference:
+    ''' denominators read only letters, "^" and plain characters.
     ''' </summary>
     Public Sub gyou23(ByVal xx As Integer, ByVal yy As Integer, ByVal st As String, ByVal su As Integer) 'st:文字 xx,yy:座標
         Dim i, j, k, w, x, z, h As Integer
@@ -775,7 +780,7 @@ Public Class Form31
                                                     g3.DrawString(a, fnt, Brushes.Black, xx + w + 3, yy)
                                                     w = w + a.Length * 16
                                                     x = x + a.Length
-                                                    g3.DrawArc(pen1b, w - a.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
+                                                    g3.DrawArc(pen1b, xx + w - a.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
 
                                                 Else
 
@@ -834,7 +839,7 @@ Public Class Form31
                                                                                     zan3 = 0
                                                                                     For h = 0 To a.Length - 1
                                                                                         If a.Substring(h, 1) = "√" Then
-                                                                                            g3.DrawString("√", fnt, Brushes.Black, w1, CType(yy - 12, Single))
+                                                                                            g3.DrawString("√", fnt, Brushes.Black, w1 + CType(zan1, Integer), CType(yy - 12, Single))
                                                                                             w2 = w1 + 15 + 5
                                                                                             w1 = w1 + 15 + 2
                                                                                             zan2 = 6
@@ -871,6 +876,14 @@ Public Class Form31
 
 
                                                                                     Next
+                                                                                    If zan2 = 6 Then
+                                                                                        u = w1 + 5
+                                                                                        If u > j And j > 0 Then
+                                                                                            g3.DrawLine(pen1b, w2 + CType(zan1, Integer), yy - 11, j + CType(zan1, Integer), yy - 11)
+                                                                                        Else
+                                                                                            g3.DrawLine(pen1b, w2 + CType(zan1, Integer), yy - 11, u + CType(zan1, Integer), yy - 11)
+                                                                                        End If
+                                                                                    End If
 
                                                                                     For h = 0 To b.Length - 1
 
@@ -1026,6 +1039,8 @@ Public Class Form31
             st = st.Remove(0, 1)
 
         Next
+        g5.Dispose()
+        img5.Dispose()
 
     End Sub
     ''' <summary>
@@ -1231,11 +1246,13 @@ Public Class Form31
         monnum = 4
         Dim i, j, k, l, m, n As Integer
         Dim a, b, c, d, e As String
-        ' i and j run from -8 to 9 and differ from each other.
-        i = 9 - rnd.Next(0, 18)
+        ' i and j run from -8 to 9, are nonzero and differ from each other.
+        Do
+            i = 9 - rnd.Next(0, 18)
+        Loop While i = 0
         Do
             j = 9 - rnd.Next(0, 18)
-        Loop While i = j
+        Loop While i = j Or j = 0
         Do
             k = 10 - rnd.Next(0, 20)
             l = 10 - rnd.Next(0, 20)
@@ -1968,6 +1985,7 @@ Public Class Form31
     ''' </summary>
     Private Sub Button7_Click(sender As Object, e As EventArgs) Handles Button7.Click
         g3.FillRectangle(Brushes.White, 0, 0, 230, 600)
+        If monst(2) Is Nothing Then Exit Sub
         gyou23(0, 10, monst(2), 18)
         ' Generators store " " here, so the equations are drawn after any generator has run. Only
         ' the "" left by syoki skips them.

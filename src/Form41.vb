@@ -114,6 +114,8 @@ ByVal iLength As Integer) As String
         gs.FillRectangle(Brushes.White, 0, 0, 30, 60)
         gs.DrawString("{", fntc, Brushes.Black, 0, 0)
         g3.DrawImage(imgs, xx - 10, yy - 13, 30, bai)
+        gs.Dispose()
+        imgs.Dispose()
     End Sub
     ''' <summary>
     ''' Same as kakko, but draws on the problem image (g).
@@ -124,6 +126,8 @@ ByVal iLength As Integer) As String
         gs.FillRectangle(Brushes.White, 0, 0, 30, 60)
         gs.DrawString("{", fntc, Brushes.Black, 0, 0)
         g.DrawImage(imgs, xx - 10, yy - 13, 30, bai)
+        gs.Dispose()
+        imgs.Dispose()
     End Sub
     ''' <summary>
     ''' Lays out a string with inline markup onto g (the problem image), starting at (xx, yy), and
@@ -269,7 +273,7 @@ ByVal iLength As Integer) As String
                                                             g.DrawString(qq, fnt, Brushes.Black, xx + i + 3, yy)
                                                             i = i + qq.Length * 16
                                                             y = y + qq.Length
-                                                            g.DrawArc(pen1b, i - qq.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
+                                                            g.DrawArc(pen1b, xx + i - qq.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
                                                         Else
                                                             ' Æ draws a plus sign with a minus sign 10 px below
                                                             ' it.
@@ -368,7 +372,7 @@ ByVal iLength As Integer) As String
                                                                                                     End If
                                                                                                 End If
                                                                                             Next
-                                                                                            If pp.IndexOf("√") > 0 Then
+                                                                                            If pp.IndexOf("√") >= 0 Then
                                                                                                 g.DrawLine(pen1b, rtx + kk, yy - 11, rtx + kk + 15 * rtn - 7, yy - 11)
                                                                                             End If
                                                                                             For h = 0 To qq.Length - 1
@@ -568,6 +572,8 @@ ByVal iLength As Integer) As String
             End If
             st = st.Remove(0, 1)
         Next
+        gs.Dispose()
+        imgs.Dispose()
     End Sub
     ''' <summary>
     ''' Uses the same markup and wrapping as gyou2, but draws on g3 (the answer image). Þ, Ý, ß and
@@ -677,7 +683,7 @@ ByVal iLength As Integer) As String
                                                     g3.DrawString(qq, fnt, Brushes.Black, xx + i + 3, yy)
                                                     i = i + qq.Length * 16
                                                     y = y + qq.Length
-                                                    g3.DrawArc(pen1b, i - qq.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
+                                                    g3.DrawArc(pen1b, xx + i - qq.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
                                                 Else
                                                     If Microsoft.VisualBasic.Left(st, 1) = "Æ" Then
                                                         g3.DrawString("+", fnt, Brushes.Black, xx + i + 3, yy - 2)
@@ -731,7 +737,7 @@ ByVal iLength As Integer) As String
                                                                                     p = 0
                                                                                     For h = 0 To pp.Length - 1
                                                                                         If pp.Substring(h, 1) = "√" Then
-                                                                                            g3.DrawString("√", fnt, Brushes.Black, h2, yy - 12)
+                                                                                            g3.DrawString("√", fnt, Brushes.Black, h2 + kk, yy - 12)
                                                                                             l2 = h2 + 15 + 5
                                                                                             h2 = h2 + 15 + 2
                                                                                             l1 = 6
@@ -759,6 +765,14 @@ ByVal iLength As Integer) As String
                                                                                             End If
                                                                                         End If
                                                                                     Next
+                                                                                    If l1 = 6 Then
+                                                                                        ll1 = h2 + 5
+                                                                                        If ll1 > p And p > 0 Then
+                                                                                            g3.DrawLine(pen1b, l2 + kk, yy - 11, p + kk, yy - 11)
+                                                                                        Else
+                                                                                            g3.DrawLine(pen1b, l2 + kk, yy - 11, ll1 + kk, yy - 11)
+                                                                                        End If
+                                                                                    End If
                                                                                     For h = 0 To qq.Length - 1
                                                                                         If qq.Substring(h, 1) >= "a" And qq.Substring(h, 1) <= "z" Then
                                                                                             g3.DrawString(qq.Substring(h, 1), fntcc, Brushes.Black, xx + i + 5 + 15 * h, 23 + yy - 12 - 5 + 2)
@@ -887,6 +901,8 @@ ByVal iLength As Integer) As String
             End If
             st = st.Remove(0, 1)
         Next
+        gs.Dispose()
+        imgs.Dispose()
     End Sub
     ''' <summary>
     ''' Clears both pictures and resets monst(1..4), mkota(1..8) and itist(1..14), so nothing from
@@ -1910,9 +1926,10 @@ ByVal iLength As Integer) As String
         ' Only the left 230 px is cleared here; the mon subs clear 300 px and syoki clears the
         ' whole visible 350x370.
         g3.FillRectangle(Brushes.White, 0, 0, 230, 600)
-        ' A problem must be generated first. Until then monst(2) is Nothing, and gyou23 reads its
-        ' Length, which throws NullReferenceException. The heading, equations and answers drawn
+        ' A problem must be generated first. Until then monst(2) is Nothing, and the sub stops
+        ' here without drawing. The heading, equations and answers drawn
         ' here all come from the last problem generated, which is the sixth of the batch.
+        If monst(2) Is Nothing Then Exit Sub
         Call gyou23(0, 10, monst(2), 18)
         If monst(3) <> "" Then
             ' monst(3) and monst(4) are set to a single space by every Monq sub, so they are never

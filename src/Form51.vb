@@ -106,6 +106,8 @@ Public Class Form51
         gg.FillRectangle(Brushes.White, 0, 0, 30, 60)
         gg.DrawString("{", fntc, Brushes.Black, 0, 0)
         g3.DrawImage(imguku, xx - 10, yy - 13, 30, bai)
+        gg.Dispose()
+        imguku.Dispose()
     End Sub
 
     ''' <summary>
@@ -117,6 +119,8 @@ Public Class Form51
         gg.FillRectangle(Brushes.White, 0, 0, 30, 60)
         gg.DrawString("{", fntc, Brushes.Black, 0, 0)
         g.DrawImage(imguku, xx - 10, yy - 13, 30, bai)
+        gg.Dispose()
+        imguku.Dispose()
     End Sub
 
     Sub gyou2(ByVal xx As Integer, ByVal yy As Integer, ByVal st As String, ByVal su As Integer)
@@ -304,7 +308,7 @@ Public Class Form51
                 poo2 = poo2 + buf21.Length
 
 
-                g.DrawArc(pen1b, (poo1 - (buf21.Length * 8)) - 8, (yy - 2), 24, 10, 185, 170)
+                g.DrawArc(pen1b, xx + (poo1 - (buf21.Length * 8)) - 8, (yy - 2), 24, 10, 185, 170)
 
             ElseIf Microsoft.VisualBasic.Left(st, 1) = "Æ" Then
                 '－
@@ -385,7 +389,7 @@ Public Class Form51
                                 sokukaijo = sokukaijo + 10
                             Else
                                 If p.Substring(j, 1) >= "a" And p.Substring(j, 1) <= "z" Then
-                                    If p.Substring(j, 1) >= "a" Then
+                                    If p.Substring(j, 1) = "y" Then
                                         g.DrawString(p.Substring(j, 1), fntcc, Brushes.Black, sokukaijo + poo22, yy - 12 - 5 - 3)
                                     Else
                                         g.DrawString(p.Substring(j, 1), fntcc, Brushes.Black, sokukaijo + poo22, yy - 12 - 5 + 2)
@@ -404,7 +408,7 @@ Public Class Form51
                             End If
                         Next
 
-                        If p.IndexOf("√") > 0 Then
+                        If p.IndexOf("√") >= 0 Then
                             g.DrawLine(pen1b, putx + poo22, yy - 11, putx + poo22 + 15 * lenp - 7, yy - 11)
                         End If
 
@@ -567,6 +571,8 @@ Public Class Form51
             ' trimmed their payload above.
             st = st.Remove(0, 1)
         Next
+        gu.Dispose()
+        imgu.Dispose()
 
     End Sub
 
@@ -745,7 +751,7 @@ Public Class Form51
                 poo2 = poo2 + buf21.Length
 
 
-                g3.DrawArc(pen1b, (poo1 - (buf21.Length * 8)) - 8, (yy - 2), 24, 10, 185, 170)
+                g3.DrawArc(pen1b, xx + (poo1 - (buf21.Length * 8)) - 8, (yy - 2), 24, 10, 185, 170)
 
             ElseIf Microsoft.VisualBasic.Left(st, 1) = "Æ" Then
                 '－
@@ -807,7 +813,7 @@ Public Class Form51
 
                         For j = 0 To p.Length - 1
                             If p.Substring(j, 1) = "√" Then
-                                g3.DrawString("√", fnt, Brushes.Black, sokukaijo, yy - 12)
+                                g3.DrawString("√", fnt, Brushes.Black, sokukaijo + poo22, yy - 12)
                                 akr = sokukaijo + 15 + 5
                                 sokukaijo = sokukaijo + 15 + 2
 
@@ -847,6 +853,14 @@ Public Class Form51
                                 End If
                             End If
                         Next
+                        If ks = 6 Then
+                            taka = sokukaijo + 5
+                            If taka > sokurp And sokurp > 0 Then
+                                g3.DrawLine(pen1b, akr + poo22, yy - 11, sokurp + poo22, yy - 11)
+                            Else
+                                g3.DrawLine(pen1b, akr + poo22, yy - 11, taka + poo22, yy - 11)
+                            End If
+                        End If
 
 
                         For j = 0 To q.Length - 1
@@ -962,6 +976,8 @@ Public Class Form51
 
             st = st.Remove(0, 1)
         Next
+        gu.Dispose()
+        imgu.Dispose()
 
     End Sub
 
@@ -2233,6 +2249,7 @@ Public Class Form51
     Private Sub Button7_Click(sender As Object, e As EventArgs) Handles Button7.Click
 
         g3.FillRectangle(Brushes.White, 0, 0, 230, 600)
+        If monst(2) Is Nothing Then Exit Sub
         gyou23(0, 10, monst(2), 18)
 
         ' syoki empties monst(3) and monst(4) and every Monq sets them to a space, so the

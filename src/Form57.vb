@@ -108,6 +108,7 @@ Public Class Form57
         ' starting values.
         Dim pageSetup As New PageSetupDialog : pageSetup.Document = pd : pageSetup.PageSettings.Margins.Top = 150 : pageSetup.PageSettings.Margins.Bottom = 150 : pageSetup.PageSettings.Margins.Right = 150 : pageSetup.PageSettings.Margins.Left = 150
         If prnDlg.ShowDialog() = System.Windows.Forms.DialogResult.OK Then If pageSetup.ShowDialog() = System.Windows.Forms.DialogResult.OK Then pd.Print()
+        pageSetup.Dispose() : prnDlg.Dispose() : pd.Dispose()
     End Sub
 
     ''' <summary>
@@ -129,6 +130,7 @@ Public Class Form57
         g11.FillRectangle(Brushes.White, 0, 0, 30, 60)
         g11.DrawString("{", fntc, Brushes.Black, 0, 0)
         g3.DrawImage(img11, xx - 10, yy - 13, 30, bai)
+        g11.Dispose() : img11.Dispose()
     End Sub
 
     ''' <summary>
@@ -140,6 +142,7 @@ Public Class Form57
         g11.FillRectangle(Brushes.White, 0, 0, 30, 60)
         g11.DrawString("{", fntc, Brushes.Black, 0, 0)
         g.DrawImage(img11, xx - 10, yy - 13, 30, bai)
+        g11.Dispose() : img11.Dispose()
     End Sub
 
     ''' <summary>
@@ -207,7 +210,7 @@ Public Class Form57
                         g.DrawString(s, fonttype1, Brushes.Black, xx + a + 3, yy) : a += s.Length * 16 : b += s.Length
                     ElseIf Strings.Left(st, 1) = "¢" Then
                         st = st.Remove(0, 1) + "   " : f = st.IndexOf("¢") : s = Strings.Left(st, f) : s2 = "" : For pp As Integer = 1 To s.Length + 2 : s2 += " " : Next : st = st.Remove(0, f) + s2
-                        g.DrawString(s, fonttype1, Brushes.Black, xx + a + 3, yy) : a += s.Length * 16 : b += s.Length : g.DrawArc(pen1b, a - s.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
+                        g.DrawString(s, fonttype1, Brushes.Black, xx + a + 3, yy) : a += s.Length * 16 : b += s.Length : g.DrawArc(pen1b, xx + a - s.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
                     ElseIf Strings.Left(st, 1) = "Æ" Then
                         ' ± is built from a + and a - drawn 10 px apart in one 17 px slot.
                         g.DrawString("+", fonttype1, Brushes.Black, xx + a + 3, yy - 2) : g.DrawString("-", fonttype1, Brushes.Black, xx + a + 3, yy + 8) : a += 17 : b += 1
@@ -267,7 +270,7 @@ Public Class Form57
                                     End If
                                 End If
                             Next
-                            If s.IndexOf("√") > 0 Then
+                            If s.IndexOf("√") >= 0 Then
                                 g.DrawLine(pen1b, xx3 + k, yy - 11, xx3 + k + 15 * su2 - 7, yy - 11) '分子の√とる
                             End If
 
@@ -390,6 +393,7 @@ Public Class Form57
             End If
             st = st.Remove(0, 1)
         Next
+        g11.Dispose() : img11.Dispose()
     End Sub
 
     ''' <summary>
@@ -431,7 +435,7 @@ Public Class Form57
                     ElseIf Strings.Left(st, 1) = "Ú" Then
                         g11.FillRectangle(Brushes.White, 0, 0, 50, 100) : g11.DrawString("{", fontgb2, Brushes.Black, -7, 0) : g.DrawImage(img11, xx + a + 5, yy - 12, 50, 210) : a += hh : b += 1
                     ElseIf Strings.Left(st, 1) = "Ù" Then
-                        g11.FillRectangle(Brushes.White, 0, 0, 50, 100) : g11.DrawString("}", fontgb2, Brushes.Black, -4, 0) : g.DrawImage(img11, xx + a + 3, yy - 12, 50, 200) : a += hc - 5 + 3 : b += 1
+                        g11.FillRectangle(Brushes.White, 0, 0, 50, 100) : g11.DrawString("}", fontgb2, Brushes.Black, -4, 0) : g.DrawImage(img11, xx + a + 3, yy - 12, 50, 210) : a += hc - 5 + 3 : b += 1
                     ElseIf Strings.Left(st, 1) = "&" Then
                         st = st.Remove(0, 1) + "   " : f = st.IndexOf("&") : s = Strings.Left(st, f) : s2 = "" : For pp As Integer = 1 To s.Length + 2 : s2 += " " : Next : st = st.Remove(0, f) + s2
                         g.DrawString("√", fontgb2, Brushes.Black, xx + a + 3, yy - 1) : g.DrawString(s, fontgb2, Brushes.Black, xx + a + 3 + 12, yy + 1) : a += s.Length * 13 + 17 : b += s.Length + 1 : g.DrawLine(pen1b, xx + a - s.Length * 12, yy + 0, xx + a, yy + 0)
@@ -440,7 +444,7 @@ Public Class Form57
                         g.DrawString(s, fontgb2, Brushes.Black, xx + a + 3, yy) : a += s.Length * hf : b += s.Length
                     ElseIf Strings.Left(st, 1) = "¢" Then
                         st = st.Remove(0, 1) + "   " : f = st.IndexOf("¢") : s = Strings.Left(st, f) : s2 = "" : For pp As Integer = 1 To s.Length + 2 : s2 += " " : Next : st = st.Remove(0, f) + s2
-                        g.DrawString(s, fontgb2, Brushes.Black, xx + a + 3, yy) : a += s.Length * 16 : b += s.Length : g.DrawArc(pen1b, a - s.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
+                        g.DrawString(s, fontgb2, Brushes.Black, xx + a + 3, yy) : a += s.Length * 16 : b += s.Length : g.DrawArc(pen1b, xx + a - s.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
                     ElseIf Strings.Left(st, 1) = "Æ" Then
                         g.DrawString("+", fontgb2, Brushes.Black, xx + a + 3, yy - 2) : g.DrawString("-", fontgb2, Brushes.Black, xx + a + 3, yy + 8) : a += 17 : b += 1
                     ElseIf Strings.Left(st, 1) = "^" Then
@@ -480,7 +484,7 @@ Public Class Form57
                                     End If
                                 End If
                             Next
-                            If s.IndexOf("√") > 0 Then
+                            If s.IndexOf("√") >= 0 Then
                                 g.DrawLine(pen1b, xx3 + k, yy - 13, xx3 + k + hb * su2 - 7, yy - 13) '分子の√とる
                             End If
 
@@ -582,6 +586,7 @@ Public Class Form57
             End If
             st = st.Remove(0, 1)
         Next
+        g11.Dispose() : img11.Dispose()
     End Sub
 
     ''' <summary>
@@ -595,7 +600,7 @@ Public Class Form57
         Dim xx2, kaku2 As Integer
         d = 40 : yy += 12 : a = 0 : b = 0
         For bun As Integer = 1 To st.Length
-            If Strings.Left(st, 1) >= "a" And Strings.Left(st, bun) <= "z" Then
+            If Strings.Left(st, 1) >= "a" And Strings.Left(st, 1) <= "z" Then
                 g3.DrawString(Strings.Left(st, 1), fonttype3, Brushes.Black, xx + a, yy - 6 + 2)
                 If Strings.Left(st, 1) = "m" Or Strings.Left(st, 1) = "w" Then
                     a += 22
@@ -622,7 +627,7 @@ Public Class Form57
                     g3.DrawString(s, fonttype1, Brushes.Black, xx + a + 3, yy) : a += s.Length * 16 : b += s.Length
                 ElseIf Strings.Left(st, 1) = "¢" Then
                     st = st.Remove(0, 1) + "   " : f = st.IndexOf("¢") : s = Strings.Left(st, f) : s2 = "" : For pp As Integer = 1 To s.Length + 2 : s2 += " " : Next : st = st.Remove(0, f) + s2
-                    g3.DrawString(s, fonttype1, Brushes.Black, xx + a + 3, yy) : a += s.Length * 16 : b += s.Length : g3.DrawArc(pen1b, a - s.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
+                    g3.DrawString(s, fonttype1, Brushes.Black, xx + a + 3, yy) : a += s.Length * 16 : b += s.Length : g3.DrawArc(pen1b, xx + a - s.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
                 ElseIf Strings.Left(st, 1) = "Æ" Then
                     g3.DrawString("+", fonttype1, Brushes.Black, xx + a + 3, yy - 2) : g3.DrawString("-", fonttype1, Brushes.Black, xx + a + 3, yy + 8) : a += 17 : b += 1
                 ElseIf Strings.Left(st, 1) = "^" Then
@@ -642,7 +647,7 @@ Public Class Form57
                         k = (s2.ToString.Length - s.ToString.Length) * 7 : xx2 = xx + a + 5 : i = 0 : kaku = 0 : m = 0 : n = 0 : kaku2 = 0
                         For pp As Integer = 0 To s.Length - 1
                             If s.Substring(pp, 1) = "√" Then
-                                g3.DrawString("√", fonttype1, Brushes.Black, xx2, yy - 12) : i = xx2 + 15 + 5 : xx2 += 15 + 2 : kaku = 6 : kaku2 = 2                               '分子が
+                                g3.DrawString("√", fonttype1, Brushes.Black, xx2 + k, yy - 12) : i = xx2 + 15 + 5 : xx2 += 15 + 2 : kaku = 6 : kaku2 = 2                               '分子が
                             ElseIf s.Substring(pp, 1) = "Æ" Then
                                 g3.DrawString("+", fonttype1, Brushes.Black, xx2 + k, yy - 14) : g3.DrawString("-", fonttype1, Brushes.Black, xx2 + k, yy - 4) : xx2 += 14 '符号
                             ElseIf s.Substring(pp, 1) = "^" Then
@@ -661,6 +666,14 @@ Public Class Form57
                                 End If
                             End If
                         Next
+                        If kaku = 6 Then
+                            m = xx2 + 5
+                            If m > n And n > 0 Then
+                                g3.DrawLine(pen1b, i + k, yy - 11, n + k, yy - 11) '分子の√とる
+                            Else
+                                g3.DrawLine(pen1b, i + k, yy - 11, m + k, yy - 11) '分子の√とる
+                            End If
+                        End If
                         For pp As Integer = 0 To s2.Length - 1
                             If s2.Substring(pp, 1) >= "a" And s2.Substring(pp, 1) <= "z" Then
                                 g3.DrawString(s2.Substring(pp, 1), fonttype3, Brushes.Black, xx + a + 5 + 15 * pp, 23 + yy - 12 - 5 + 2) : '分母の数
@@ -736,6 +749,7 @@ Public Class Form57
             End If
             st = st.Remove(0, 1)
         Next
+        g11.Dispose() : img11.Dispose()
     End Sub
 
     ''' <summary>

@@ -110,6 +110,8 @@ Public Class Form61
         g10.FillRectangle(Brushes.White, 0, 0, 30, 60)
         g10.DrawString("{", fntc, Brushes.Black, 0, 0)
         g3.DrawImage(img10, xx - 10, yy - 13, 30, bai)
+        g10.Dispose()
+        img10.Dispose()
     End Sub
     Sub gkakko(ByVal xx As Integer, ByVal yy As Integer, ByVal bai As Integer)
 
@@ -118,6 +120,8 @@ Public Class Form61
         g10.FillRectangle(Brushes.White, 0, 0, 30, 60)
         g10.DrawString("{", fntc, Brushes.Black, 0, 0)
         g.DrawImage(img10, xx - 10, yy - 13, 30, bai)
+        g10.Dispose()
+        img10.Dispose()
     End Sub
 
     ''' <summary>
@@ -251,7 +255,7 @@ Public Class Form61
                             xx + x2 + 3, yy)
                     x2 = x2 + kotaba.Length * 16
                     x3 += kotaba.Length
-                    g.DrawArc(pen1b, x2 - kotaba.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
+                    g.DrawArc(pen1b, xx + x2 - kotaba.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
                 ElseIf Strings.Left(st, 1) = "Æ" Then
                     ' "Æ" draws a plus-minus sign by stacking "+" over "-".
                     g.DrawString("+", fnt, Brushes.Black,
@@ -332,7 +336,7 @@ Public Class Form61
                                     kx = kx + 10
                                 Else
                                     If (koba.Substring(i2, 1) >= "a") And (koba.Substring(i2, 1) <= "z") Then
-                                        If koba.Substring(i2, 1) >= "a" Then
+                                        If koba.Substring(i2, 1) = "y" Then
                                             g.DrawString(koba.Substring(i2, 1), fntcc, Brushes.Black,
                                             kx + sa, yy - 12 - 5 - 3)
                                         Else
@@ -354,7 +358,7 @@ Public Class Form61
                                     End If
                                 End If
                             Next
-                            If koba.IndexOf("√") > 0 Then
+                            If koba.IndexOf("√") >= 0 Then
                                 g.DrawLine(pen1b, w1 + sa, yy - 11, w1 + sa + 15 * w2 - 7, yy - 11)
                             End If
                             For i2 As Integer = 0 To koba2.Length - 1
@@ -524,6 +528,8 @@ Public Class Form61
             End If
             st = st.Remove(0, 1)
         Next
+        gp.Dispose()
+        imgp.Dispose()
     End Sub
     ''' <summary>
     ''' Same layout as gyou2, drawn on img3 for the answer panel. There is no "Þ"/"Ý" switch and no
@@ -633,7 +639,7 @@ Public Class Form61
                         xx + x2 + 3, yy)
                 x2 = x2 + kotaba.Length * 16
                 x3 += kotaba.Length
-                g3.DrawArc(pen1b, x2 - kotaba.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
+                g3.DrawArc(pen1b, xx + x2 - kotaba.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
             ElseIf Strings.Left(st, 1) = "Æ" Then
                 g3.DrawString("+", fnt, Brushes.Black,
                         xx + x2 + 3, yy - 2)
@@ -689,7 +695,7 @@ Public Class Form61
                         For i2 As Integer = 0 To koba.Length - 1
                             If koba.Substring(i2, 1) = "√" Then
                                 g3.DrawString("√", fnt, Brushes.Black,
-                                   kx, yy - 12)
+                                   kx + sa, yy - 12)
                                 ra = kx + 20
                                 kx = kx + 17
                                 flag = 6
@@ -725,6 +731,14 @@ Public Class Form61
                                 End If
                             End If
                         Next
+                        If flag = 6 Then
+                            hasi = kx + 5
+                            If hasi > nn And nn > 0 Then
+                                g3.DrawLine(pen1b, ra + sa, yy - 11, nn + sa, yy - 11)
+                            Else
+                                g3.DrawLine(pen1b, ra + sa, yy - 11, hasi + sa, yy - 11)
+                            End If
+                        End If
                         For i2 As Integer = 0 To koba2.Length - 1
                             If (koba2.Substring(i2, 1) >= "a") And (koba2.Substring(i2, 1) <= "z") Then
                                 g3.DrawString(koba2.Substring(i2, 1), fntcc, Brushes.Black,
@@ -840,6 +854,8 @@ Public Class Form61
             End If
             st = st.Remove(0, 1)
         Next
+        gp.Dispose()
+        imgp.Dispose()
     End Sub
 
     ''' <summary>
@@ -1978,6 +1994,7 @@ Public Class Form61
         Button7.Click
         g3.FillRectangle(Brushes.White,
                0, 0, 600, 600)
+        If monst(2) Is Nothing Then Exit Sub
         If mkota(1) <> " " Then
             gyou23(0, 10, monst(2), 18)
             If monst(3) <> "" Then

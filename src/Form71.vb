@@ -89,6 +89,8 @@ Public Class Form71
         g.FillRectangle(Brushes.White, 0, 0, 30, 60)
         g.DrawString("{", fntc, Brushes.Black, 0, 0)
         g3.DrawImage(img, xx - 10, yy - 13, 30, bai)
+        g.Dispose()
+        img.Dispose()
     End Sub
     ''' <summary>
     ''' Works like kakko but draws on the problem picture. Me.g is needed because the local g hides
@@ -100,6 +102,8 @@ Public Class Form71
         g.FillRectangle(Brushes.White, 0, 0, 30, 60)
         g.DrawString("{", fntc, Brushes.Black, 0, 0)
         Me.g.DrawImage(img, xx - 10, yy - 13, 30, bai)
+        g.Dispose()
+        img.Dispose()
     End Sub
     ''' <summary>
     ''' Lays out marked-up text on img starting at (xx, yy + 12), wrapping at su full-width
@@ -211,7 +215,7 @@ Public Class Form71
                 g.DrawString(moji, fnt, Brushes.Black, xx + w + 3, yy)
                 w = w + moji.Length * 16
                 p = p + moji.Length
-                g.DrawArc(pen1b, w - moji.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
+                g.DrawArc(pen1b, xx + w - moji.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
             ElseIf Strings.Left(st, 1) = "Æ" Then
                 g.DrawString("+", fnt, Brushes.Black, xx + w + 3, yy - 2)
                 g.DrawString("-", fnt, Brushes.Black, xx + w + 3, yy + 8)
@@ -283,7 +287,7 @@ Public Class Form71
                                 hr = hr + 10
                             Else
                                 If dai.Substring(i, 1) >= "a" And dai.Substring(i, 1) <= "z" Then
-                                    If dai.Substring(i, 1) >= "a" Then
+                                    If dai.Substring(i, 1) = "y" Then
                                         g.DrawString(dai.Substring(i, 1), fntcc, Brushes.Black, hr + m2, yy - 12 - 5 - 3)
                                     Else
                                         g.DrawString(dai.Substring(i, 1), fntcc, Brushes.Black, hr + m2, yy - 12 - 5 + 2)
@@ -299,7 +303,7 @@ Public Class Form71
                                 End If
                             End If
                         Next
-                        If dai.IndexOf("√") > 0 Then
+                        If dai.IndexOf("√") >= 0 Then
                             g.DrawLine(pen1b, hrs + m2, yy - 11, hrs + m2 + 15 * hre - 7, yy - 11)
                         End If
                         For i = 0 To kota.Length - 1
@@ -445,6 +449,8 @@ Public Class Form71
             End If
             st = st.Remove(0, 1)
         Next
+        gv.Dispose()
+        imgv.Dispose()
     End Sub
     ''' <summary>
     ''' Follows the same layout rules as gyou2 but draws on img3, the answer picture. It has no kumi
@@ -541,7 +547,7 @@ Public Class Form71
                 g3.DrawString(moji, fnt, Brushes.Black, xx + w + 3, yy)
                 w = w + moji.Length * 16
                 p = p + moji.Length
-                g3.DrawArc(pen1b, w - moji.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
+                g3.DrawArc(pen1b, xx + w - moji.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
             ElseIf Strings.Left(st, 1) = "Æ" Then
                 g3.DrawString("+", fnt, Brushes.Black, xx + w + 3, yy - 2)
                 g3.DrawString("-", fnt, Brushes.Black, xx + w + 3, yy + 8)
@@ -588,7 +594,7 @@ Public Class Form71
                         Dim x1 As Integer = 0
                         For i = 0 To dai.Length - 1
                             If dai.Substring(i, 1) = "√" Then
-                                g3.DrawString("√", fnt, Brushes.Black, hr, yy - 12)
+                                g3.DrawString("√", fnt, Brushes.Black, hr + m2, yy - 12)
                                 hra = hr + 15 + 5
                                 hr = hr + 15 + 2
                                 hrn1 = 6
@@ -618,6 +624,14 @@ Public Class Form71
                                 End If
                             End If
                         Next
+                        If hrn1 = 6 Then
+                            hre = hr + 5
+                            If hre > hrm And hrm > 0 Then
+                                g3.DrawLine(pen1b, hra + m2, yy - 11, hrm + m2, yy - 11)
+                            Else
+                                g3.DrawLine(pen1b, hra + m2, yy - 11, hre + m2, yy - 11)
+                            End If
+                        End If
                         For i = 0 To kota.Length - 1
                             If kota.Substring(i, 1) >= "a" And kota.Substring(i, 1) <= "z" Then
                                 g3.DrawString(kota.Substring(i, 1), fntcc, Brushes.Black, xx + w + 5 + 15 * i, 23 + yy - 12 - 5 + 2)
@@ -718,6 +732,8 @@ Public Class Form71
             End If
             st = st.Remove(0, 1)
         Next
+        gv.Dispose()
+        imgv.Dispose()
     End Sub
     ''' <summary>
     ''' Clears both pictures and the per-problem buffers before each problem is built. Without this,
@@ -970,6 +986,7 @@ Public Class Form71
             s3 = rnd.Next(1, 4)
             If ni1 * e3 * s3 = ni3 * e1 * s3 And ni1 * e3 * s3 = ni3 * e3 * s1 Then ka = True
             If ni2 * e3 * s3 = ni3 * e2 * s3 And ni2 * e3 * s3 = ni3 * e3 * s2 Then ka = True
+            If ni1 * (e2 * s3 - e3 * s2) - e1 * (ni2 * s3 - ni3 * s2) + s1 * (ni2 * e3 - ni3 * e2) = 0 Then ka = True
 
         Loop While ka
 
@@ -1518,6 +1535,7 @@ Public Class Form71
     ''' </summary>
     Private Sub Button7_Click(sender As Object, e As EventArgs) Handles Button7.Click
         g3.FillRectangle(Brushes.White, 0, 0, 600, 600)
+        If monst(2) Is Nothing Then Exit Sub
         ' mkota(1) is a single space only for the three-variable problem.
         If mkota(1) <> " " Then
             gyou23(0, 10, monst(2), 18)

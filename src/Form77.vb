@@ -122,6 +122,9 @@ Public Class Form77
                 pd.Print()
             End If
         End If
+        psdlg.Dispose()
+        pdlg.Dispose()
+        pd.Dispose()
     End Sub
 
     ' 印刷時に発生するイベント
@@ -150,6 +153,8 @@ Public Class Form77
         gkara.FillRectangle(Brushes.White, 0, 0, 30, 60)
         gkara.DrawString("{", fntc, Brushes.Black, 0, 0)
         g3.DrawImage(imgkara, xx - 10, yy - 13, 30, bai)
+        gkara.Dispose()
+        imgkara.Dispose()
     End Sub
     Sub gkakko(xx As Integer, yy As Integer, bai As Integer)
         Dim imgkara As New Bitmap(30, 60)
@@ -157,6 +162,8 @@ Public Class Form77
         gkara.FillRectangle(Brushes.White, 0, 0, 30, 60)
         gkara.DrawString("{", fntc, Brushes.Black, 0, 0)
         g.DrawImage(imgkara, xx - 10, yy - 13, 30, bai)
+        gkara.Dispose()
+        imgkara.Dispose()
     End Sub
 
     ''' <summary>
@@ -284,7 +291,7 @@ Public Class Form77
                 g.DrawString(kr, fonttype1, Brushes.Black, xx + count + 3, yy)
                 count = count + kr.Length * 16
                 gyoucount = gyoucount + kr.Length
-                g.DrawArc(pen1b, count - kr.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
+                g.DrawArc(pen1b, xx + count - kr.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
 
             ElseIf Strings.Left(st, 1) = "Æ" Then
                 ' ± is built by drawing + and then a - 10 px lower.
@@ -381,9 +388,8 @@ Public Class Form77
                                 End If
                             Next
 
-                            ' The overline is drawn here only when the root sign sits after index
-                            ' 0.
-                            If str1.IndexOf("√") > 0 Then
+                            ' The overline is drawn here only when the numerator has a root sign.
+                            If str1.IndexOf("√") >= 0 Then
                                 g.DrawLine(pen1b, yyy + hmozi, yy - 11, yyy + hmozi + 15 * mozisize - 7, yy - 11)
                             End If
 
@@ -565,6 +571,8 @@ Public Class Form77
             st = st.Remove(0, 1)
         Next
 
+        gkara.Dispose()
+        imgkara.Dispose()
     End Sub
 
     ''' <summary>
@@ -647,7 +655,7 @@ Public Class Form77
             ElseIf Strings.Left(st, 1) = "Ù" Then
                 gkara.FillRectangle(Brushes.White, 0, 0, 50, 100)
                 gkara.DrawString("}", fontb, Brushes.Black, -4, 0)
-                g.DrawImage(imgkara, xx + count + 3, yy - 12, 50, 200)
+                g.DrawImage(imgkara, xx + count + 3, yy - 12, 50, 210)
                 count = count + hanmozik - 5 + 3
                 gyoucount = gyoucount + 1
 
@@ -693,7 +701,7 @@ Public Class Form77
                 g.DrawString(kr, fontb, Brushes.Black, xx + count + 3, yy)
                 count = count + kr.Length * 16
                 gyoucount = gyoucount + kr.Length
-                g.DrawArc(pen1b, count - kr.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
+                g.DrawArc(pen1b, xx + count - kr.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
 
             ElseIf Strings.Left(st, 1) = "Æ" Then
                 g.DrawString("+", fontb, Brushes.Black, xx + count + 3, yy - 2)
@@ -768,7 +776,7 @@ Public Class Form77
                                 End If
                             Next
 
-                            If str1.IndexOf("√") > 0 Then
+                            If str1.IndexOf("√") >= 0 Then
                                 g.DrawLine(pen1b, yyy + hmozi, yy - 13, yyy + hmozi + mozik * mozisize - 7, yy - 13)
                             End If
 
@@ -925,6 +933,8 @@ Public Class Form77
             st = st.Remove(0, 1)
         Next
 
+        gkara.Dispose()
+        imgkara.Dispose()
     End Sub
     ''' <summary>
     ''' Follows the same layout rules as gyou2 but draws on img3 through g3. It has no Þ/Ý or ß/á
@@ -947,7 +957,7 @@ Public Class Form77
         gyoucount = 0
 
         For n = 1 To st.Length
-            If Strings.Left(st, 1) >= "a" And Strings.Left(st, n) <= "z" Then
+            If Strings.Left(st, 1) >= "a" And Strings.Left(st, 1) <= "z" Then
                 g3.DrawString(Strings.Left(st, 1), fonttype3, Brushes.Black, xx + count, yy - 6 + 2)
                 If Strings.Left(st, 1) = "m" Or Strings.Left(st, 1) = "w" Then
                     count = count + 22
@@ -1025,7 +1035,7 @@ Public Class Form77
                 g3.DrawString(kr, fonttype1, Brushes.Black, xx + count + 3, yy)
                 count = count + kr.Length * 16
                 gyoucount = gyoucount + kr.Length
-                g3.DrawArc(pen1b, count - kr.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
+                g3.DrawArc(pen1b, xx + count - kr.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
 
             ElseIf Strings.Left(st, 1) = "Æ" Then
                 g3.DrawString("+", fonttype1, Brushes.Black, xx + count + 3, yy - 2)
@@ -1072,7 +1082,7 @@ Public Class Form77
                             sai = 0 : xx1 = 0 : xx2 = 0 : num1 = 0 : kugiri = 0
                             For len1 = 0 To str1.Length - 1
                                 If str1.Substring(len1, 1) = "√" Then
-                                    g3.DrawString("√", fonttype1, Brushes.Black, xxx, yy - 12)
+                                    g3.DrawString("√", fonttype1, Brushes.Black, xxx + hmozi, yy - 12)
                                     xx1 = xxx + 15 + 5
                                     xxx = xxx + 15 + 2
                                     sai = 6
@@ -1099,6 +1109,14 @@ Public Class Form77
                                     End If
                                 End If
                             Next
+                            If sai = 6 Then
+                                num1 = xxx + 5
+                                If num1 > xx2 And xx2 > 0 Then
+                                    g3.DrawLine(pen1b, xx1 + hmozi, yy - 11, xx2 + hmozi, yy - 11)
+                                Else
+                                    g3.DrawLine(pen1b, xx1 + hmozi, yy - 11, num1 + hmozi, yy - 11)
+                                End If
+                            End If
 
                             For count2 = 0 To str2.Length - 1
                                 If str2.Substring(count2, 1) >= "a" And str2.Substring(count2, 1) <= "z" Then
@@ -1218,6 +1236,8 @@ Public Class Form77
             st = st.Remove(0, 1)
         Next
 
+        gkara.Dispose()
+        imgkara.Dispose()
     End Sub
     ''' <summary>
     ''' Copies the displayed image, which is the reduced 610x908 canvas, not the print-size img.
@@ -1352,6 +1372,9 @@ Public Class Form77
                     End If
                 End If
             Else
+                If mondai(kaihen1).Length >= 230 Then
+                    gyou3(20 + xx, moniti(kaihen1) + yy, mondai(kaihen1), 24)
+                End If
                 If monkotas(kaihen1 + 70) <> "" And monkotas(kaihen1 + 60) <> "" Then
                     gkakko(7 + xx + 50, moniti(kaihen1 + 50) + yy, 200)
                     gyou2(20 + xx + 50, moniti(kaihen1 + 50) + yy, monkotas(kaihen1 + 10), 10)
@@ -1373,7 +1396,7 @@ Public Class Form77
                 If monkotas(kaihen1 + 20) = "" Then
                     gyou2(170 + xx, 590 + yy, monkotas(kaihen1 + 30), 18)
                 Else
-                    If monkotas(kaihen1 + 60) <> "" And monkotas(kaihen1 + 60) <> "" Then
+                    If monkotas(kaihen1 + 50) <> "" And monkotas(kaihen1 + 60) <> "" And monkotas(kaihen1 + 70) <> "" Then
                         gyou2(170 + xx, 590 + yy, monkotas(kaihen1 + 50) & "," & monkotas(kaihen1 + 60) & "," & monkotas(kaihen1 + 70), 18)
                     Else
                         gyou2(170 + xx, 590 + yy, monkotas(kaihen1 + 20) & "," & monkotas(kaihen1 + 30), 18)

@@ -117,6 +117,9 @@ Public Class Form67
                 pd.Print()
             End If
         End If
+        pageSetupdialog1.Dispose()
+        printDialog1.Dispose()
+        pd.Dispose()
     End Sub
 
     ''' <summary>
@@ -146,6 +149,8 @@ Public Class Form67
         memoryGraphics.FillRectangle(Brushes.White, 0, 0, 30, 60)
         memoryGraphics.DrawString("{", fntc, Brushes.Black, 0, 0)
         g3.DrawImage(memoryImage, xx - 10, yy - 13, 30, bai)
+        memoryGraphics.Dispose()
+        memoryImage.Dispose()
     End Sub
 
     ''' <summary>
@@ -158,6 +163,8 @@ Public Class Form67
         memoryGraphics.FillRectangle(Brushes.White, 0, 0, 30, 60)
         memoryGraphics.DrawString("{", fntc, Brushes.Black, 0, 0)
         g.DrawImage(memoryImage, xx - 10, yy - 13, 30, bai)
+        memoryGraphics.Dispose()
+        memoryImage.Dispose()
     End Sub
 
     ''' <summary>
@@ -288,7 +295,7 @@ Public Class Form67
                 g.DrawString(y1, fonttype1, Brushes.Black, xx + trace + 3, yy)
                 trace = trace + y1.Length * 16
                 su1 = su1 + y1.Length
-                g.DrawArc(pen1b, trace - y1.Length * 8 - 8,
+                g.DrawArc(pen1b, xx + trace - y1.Length * 8 - 8,
          yy - 2, 24, 10, 185, 170)
             ElseIf Strings.Left(st, 1) = "Æ" Then
                 ' "Æ" draws ± by stacking "+" over a "-" 10 px lower.
@@ -390,7 +397,7 @@ Public Class Form67
                             End If
                         End If
                     Next
-                    If y1.IndexOf("√") > 0 Then
+                    If y1.IndexOf("√") >= 0 Then
                         g.DrawLine(pen1b, xxsi + hosei, yy - 11,
              xxsi + hosei + 15 * xxsa - 7, yy - 11)
                     End If
@@ -563,6 +570,8 @@ Public Class Form67
             ' so this Remove never runs on an empty string.
             st = st.Remove(0, 1)
         Next
+        memoryGraphics.Dispose()
+        memoryImage.Dispose()
     End Sub
 
     ''' <summary>
@@ -645,7 +654,7 @@ Public Class Form67
             ElseIf Strings.Left(st, 1) = "Ù" Then
                 memoryGraphics.FillRectangle(Brushes.White, 0, 0, 50, 100)
                 memoryGraphics.DrawString("}", fonttype4, Brushes.Black, -4, 0)
-                g.DrawImage(memoryImage, xx + trace + 3, yy - 12, 50, 200)
+                g.DrawImage(memoryImage, xx + trace + 3, yy - 12, 50, 210)
                 trace = trace + sa3 - 5 + 3
                 su1 = su1 + 1
             ElseIf Strings.Left(st, 1) = "&" Then
@@ -698,7 +707,7 @@ Public Class Form67
                 g.DrawString(y1, fonttype4, Brushes.Black, xx + trace + 3, yy)
                 trace = trace + y1.Length * 16
                 su1 = su1 + y1.Length
-                g.DrawArc(pen1b, trace - y1.Length * 8 - 8,
+                g.DrawArc(pen1b, xx + trace - y1.Length * 8 - 8,
          yy - 2, 24, 10, 185, 170)
             ElseIf Strings.Left(st, 1) = "Æ" Then
                 g.DrawString("+", fonttype4, Brushes.Black, xx + trace + 3, yy - 2)
@@ -787,7 +796,7 @@ Public Class Form67
                             End If
                         End If
                     Next
-                    If y1.IndexOf("√") > 0 Then
+                    If y1.IndexOf("√") >= 0 Then
                         g.DrawLine(pen1b, xxsi + hosei, yy - 13,
              xxsi + hosei + sa2 * xxsa - 7, yy - 13)
                     End If
@@ -935,6 +944,8 @@ Public Class Form67
             End If
             st = st.Remove(0, 1)
         Next
+        memoryGraphics.Dispose()
+        memoryImage.Dispose()
     End Sub
 
     ''' <summary>
@@ -953,7 +964,7 @@ Public Class Form67
         Dim su1 As Integer = 0
         Dim hosei0 As Integer
         For i = 1 To st.Length
-            If Strings.Left(st, 1) >= "a" And Strings.Left(st, i) <= "z" Then
+            If Strings.Left(st, 1) >= "a" And Strings.Left(st, 1) <= "z" Then
                 g3.DrawString(Strings.Left(st, 1), fonttype3, Brushes.Black, xx + trace, yy - 6 + 2)
                 If Strings.Left(st, 1) = "m" Or Strings.Left(st, 1) = "w" Then
                     trace = trace + 22
@@ -1039,7 +1050,7 @@ Public Class Form67
                 g3.DrawString(y1, fonttype1, Brushes.Black, xx + trace + 3, yy)
                 trace = trace + y1.Length * 16
                 su1 = su1 + y1.Length
-                g3.DrawArc(pen1b, trace - y1.Length * 8 - 8,
+                g3.DrawArc(pen1b, xx + trace - y1.Length * 8 - 8,
    yy - 2, 24, 10, 185, 170)
             ElseIf Strings.Left(st, 1) = "Æ" Then
                 g3.DrawString("+", fonttype1, Brushes.Black, xx + trace + 3, yy - 2)
@@ -1098,7 +1109,7 @@ Public Class Form67
                     hosei = (y2.ToString.Length - y1.ToString.Length) * 7
                     For j = 0 To y1.Length - 1
                         If y1.Substring(j, 1) = "√" Then
-                            g3.DrawString("√", fonttype1, Brushes.Black, xxx, yy - 12)
+                            g3.DrawString("√", fonttype1, Brushes.Black, xxx + hosei, yy - 12)
                             katati = xxx + 15 + 5
                             xxx = xxx + 15 + 2
                             kouho = 6
@@ -1129,6 +1140,14 @@ Public Class Form67
                             End If
                         End If
                     Next
+                    If kouho = 6 Then
+                        kouho1 = xxx + 5
+                        If kouho1 > ene And ene > 0 Then
+                            g3.DrawLine(pen1b, katati + hosei, yy - 11, ene + hosei, yy - 11)
+                        Else
+                            g3.DrawLine(pen1b, katati + hosei, yy - 11, kouho1 + hosei, yy - 11)
+                        End If
+                    End If
                     For j = 0 To y2.Length - 1
                         If y2.Substring(j, 1) >= "a" And y2.Substring(j, 1) <= "z" Then
                             g3.DrawString(y2.Substring(j, 1), fonttype3,
@@ -1249,6 +1268,8 @@ Public Class Form67
             End If
             st = st.Remove(0, 1)
         Next
+        memoryGraphics.Dispose()
+        memoryImage.Dispose()
     End Sub
 
     ''' <summary>
@@ -1338,7 +1359,7 @@ Public Class Form67
                 gkakko(200 + xx, 10 + yy, 150)
             End If
             ' Only text shorter than 230 characters is drawn with gyou2. Longer text is drawn with
-            ' gyou3 further down when the brace layout is used.
+            ' gyou3 further down.
             If mondai(j).Length < 230 Then
                 gyou2(20 + xx, moniti(j) + yy, mondai(j), 20)
             End If
@@ -1377,6 +1398,9 @@ Public Class Form67
 
 
             Else
+                If mondai(j).Length >= 230 Then
+                    gyou3(20 + xx, moniti(j) + yy, mondai(j), 24)
+                End If
                 gyou2(20 + xx + 50, moniti(j + 30) + yy, monkotas(j + 10), 10)
                 gyou2(20 + xx + 50, moniti(j + 30) + yy + 40, monkotas(j + 40), 10)
                 gyou2(20 + xx + 50, moniti(j + 30) + yy + 80, monkotas(j + 50), 10)

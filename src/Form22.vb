@@ -144,6 +144,9 @@ Public Class Form22
                 pd.Print()
             End If
         End If
+        psdlg.Dispose()
+        pdlg.Dispose()
+        pd.Dispose()
 
     End Sub
     ''' <summary>
@@ -171,6 +174,8 @@ Public Class Form22
 
         g22.DrawString("{", fntc, Brushes.Black, 0, 0)
         g3.DrawImage(img22, xx - 10, yy - 13, 30, bai)
+        g22.Dispose()
+        img22.Dispose()
     End Sub
     ''' <summary>
     ''' Same as kakko but draws onto the full sheet g.
@@ -182,6 +187,8 @@ Public Class Form22
 
         g22.DrawString("{", fntc, Brushes.Black, 0, 0)
         g.DrawImage(img22, xx - 10, yy - 13, 30, bai)
+        g22.Dispose()
+        img22.Dispose()
     End Sub
     ''' <summary>
     ''' Draws one marked-up string onto the full sheet g, with the pen starting at (xx, yy) and
@@ -332,7 +339,7 @@ Public Class Form22
                                                         g.DrawString(s1, fonttype1, Brushes.Black, xx + sd + 3, yy)
                                                         sd = sd + s1.Length * 16
                                                         msd += s1.Length
-                                                        g.DrawArc(pen1b, sd - s1.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
+                                                        g.DrawArc(pen1b, xx + sd - s1.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
                                                     Else
                                                         ' Stacks "+" over a "-" placed 10 px lower to form a
                                                         ' plus-minus sign 17 px wide.
@@ -469,7 +476,7 @@ Public Class Form22
 
                                                                                             End If
                                                                                         Next
-                                                                                        If a.IndexOf("√") > 0 Then
+                                                                                        If a.IndexOf("√") >= 0 Then
                                                                                             g.DrawLine(pen1b, iro4 + h, yy - 11, iro4 + h + 15 * iro5 - 7, yy - 11)
                                                                                         End If
                                                                                         ' Denominator characters sit 15 px apart, starting 5
@@ -705,6 +712,8 @@ Public Class Form22
             st = st.Remove(0, 1)
 
         Next
+        g1.Dispose()
+        img1.Dispose()
     End Sub
 
     ''' <summary>
@@ -795,7 +804,7 @@ Public Class Form22
                                             If Strings.Left(st, 1) = "Ù" Then
                                                 g1.FillRectangle(Brushes.White, 0, 0, 50, 100)
                                                 g1.DrawString("}", fntmblt, Brushes.Black, -4, 0)
-                                                g.DrawImage(img1, xx + sd + 3, yy - 12, 50, 200)
+                                                g.DrawImage(img1, xx + sd + 3, yy - 12, 50, 210)
                                                 sd += s4t - 5 + 3
                                                 msd += 1
                                             Else
@@ -842,7 +851,7 @@ Public Class Form22
                                                             g.DrawString(s1, fntmblt, Brushes.Black, xx + sd + 3, yy)
                                                             sd = sd + s1.Length * 16
                                                             msd += s1.Length
-                                                            g.DrawArc(pen1b, sd - s1.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
+                                                            g.DrawArc(pen1b, xx + sd - s1.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
                                                         Else
                                                             If Strings.Left(st, 1) = "Æ" Then
                                                                 g.DrawString("+", fntmblt, Brushes.Black, xx + sd + 3, yy - 2)
@@ -946,7 +955,7 @@ Public Class Form22
 
                                                                                                 End If
                                                                                             Next
-                                                                                            If a.IndexOf("√") > 0 Then
+                                                                                            If a.IndexOf("√") >= 0 Then
                                                                                                 g.DrawLine(pen1b, iro4 + h, yy - 13, iro4 + h + s3t * iro5 - 7, yy - 13)
                                                                                             End If
                                                                                             For e As Integer = 0 To a2.Length - 1
@@ -1155,6 +1164,8 @@ Public Class Form22
             st = st.Remove(0, 1)
 
         Next
+        g1.Dispose()
+        img1.Dispose()
     End Sub
 
     ''' <summary>
@@ -1175,7 +1186,7 @@ Public Class Form22
 
         ' As in gyou2, the pass count is fixed and the markup branches pad st.
         For st_len As Integer = 1 To st.Length
-            If Strings.Left(st, 1) >= "a" And Strings.Left(st, st_len) <= "z" Then
+            If Strings.Left(st, 1) >= "a" And Strings.Left(st, 1) <= "z" Then
                 g3.DrawString(Strings.Left(st, 1), fonttype3, Brushes.Black, xx + sd, yy - 6 + 2)
 
                 If Strings.Left(st, 1) = "m" Or Strings.Left(st, 1) = "w" Then
@@ -1258,7 +1269,7 @@ Public Class Form22
                                                 g3.DrawString(s1, fonttype1, Brushes.Black, xx + sd + 3, yy)
                                                 sd = sd + s1.Length * 16
                                                 msd += s1.Length
-                                                g3.DrawArc(pen1b, sd - s1.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
+                                                g3.DrawArc(pen1b, xx + sd - s1.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
                                             Else
                                                 If Strings.Left(st, 1) = "Æ" Then
                                                     g3.DrawString("+", fonttype1, Brushes.Black, xx + sd + 3, yy - 2)
@@ -1320,7 +1331,7 @@ Public Class Form22
 
                                                                                     If a.Substring(c, 1) = "√" Then
 
-                                                                                        g3.DrawString("√", fonttype1, Brushes.Black, i, yy - 12)
+                                                                                        g3.DrawString("√", fonttype1, Brushes.Black, i + h, yy - 12)
                                                                                         iro1 = i + 15 + 5
                                                                                         i = i + 15 + 2
                                                                                         iro2 = 6
@@ -1357,6 +1368,14 @@ Public Class Form22
 
                                                                                     End If
                                                                                 Next
+                                                                                If iro2 = 6 Then
+                                                                                    iro3 = i + 5
+                                                                                    If iro3 > pmx And pmx > 0 Then
+                                                                                        g3.DrawLine(pen1b, iro1 + h, yy - 11, pmx + h, yy - 11)
+                                                                                    Else
+                                                                                        g3.DrawLine(pen1b, iro1 + h, yy - 11, iro3 + h, yy - 11)
+                                                                                    End If
+                                                                                End If
                                                                                 For e As Integer = 0 To a2.Length - 1
 
                                                                                     If a2.Substring(e, 1) >= "a" And a2.Substring(e, 1) <= "z" Then
@@ -1519,6 +1538,8 @@ Public Class Form22
             st = st.Remove(0, 1)
 
         Next
+        g1.Dispose()
+        img1.Dispose()
     End Sub
 
 

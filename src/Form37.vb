@@ -127,6 +127,9 @@ Public Class Form37
                 pds.Print()
             End If
         End If
+        psd.Dispose()
+        prd.Dispose()
+        pds.Dispose()
 
 
     End Sub
@@ -153,6 +156,8 @@ Public Class Form37
         ' The 30 × bai block is opaque white, so it erases what is already under it. Draw the
         ' brace before any text that shares its area.
         g3.DrawImage(ppp, xx - 10, yy - 13, 30, bai)
+        ggg.Dispose()
+        ppp.Dispose()
     End Sub
     ''' <summary>
     ''' Same as kakko, but onto the page image. It carries the same draw-first rule.
@@ -164,6 +169,8 @@ Public Class Form37
         ggg.FillRectangle(Brushes.White, 0, 0, 30, 60)
         ggg.DrawString("{", fntc, Brushes.Black, 0, 0)
         g.DrawImage(ppp, xx - 10, yy - 13, 30, bai)
+        ggg.Dispose()
+        ppp.Dispose()
     End Sub
     ''' <summary>
     ''' Lays out one marked-up string on the page image from (xx, yy), wrapping by su. Single
@@ -396,8 +403,8 @@ Public Class Form37
 
                         ' The overline starts just after the root sign and spans hx characters,
                         ' counted from the root to the end, at 15 px each less 7. It is drawn only
-                        ' when the root is not the numerator's first character.
-                        If atama.IndexOf("√") > 0 Then g.DrawLine(pen1b, hsa + ue, yy - 11, hsa + ue + 15 * hx - 7, yy - 11)
+                        ' when the numerator holds a root.
+                        If atama.IndexOf("√") >= 0 Then g.DrawLine(pen1b, hsa + ue, yy - 11, hsa + ue + 15 * hx - 7, yy - 11)
 
 
                         For j As Integer = 0 To shitya.Length - 1
@@ -551,6 +558,8 @@ Public Class Form37
             ' that Remove(0, n) left at the front.
             st = st.Remove(0, 1)
         Next
+        gkakko.Dispose()
+        bkakko.Dispose()
     End Sub
 
 
@@ -617,7 +626,7 @@ Public Class Form37
             ElseIf Strings.Left(st, 1) = "Ù" Then
                 gkakko.FillRectangle(Brushes.White, 0, 0, 50, 100)
                 gkakko.DrawString("}", fonta, Brushes.Black, -4, 0)
-                g.DrawImage(bkakko, xx + a + 3, yy - 12, 50, 200)
+                g.DrawImage(bkakko, xx + a + 3, yy - 12, 50, 210)
                 a += rachc - 5 + 3
                 b += 1
             ElseIf Strings.Left(st, 1) = "&" Then
@@ -758,7 +767,7 @@ Public Class Form37
                             End If
                         Next
 
-                        If atama.IndexOf("√") > 0 Then g.DrawLine(pen1b, hsa + ue, yy - 13, hsa + ue + raceh * hx - 7, yy - 13)
+                        If atama.IndexOf("√") >= 0 Then g.DrawLine(pen1b, hsa + ue, yy - 13, hsa + ue + raceh * hx - 7, yy - 13)
 
                         For j As Integer = 0 To shitya.Length - 1
                             If shitya.Substring(j, 1) >= "a" And shitya.Substring(j, 1) <= "z" Then
@@ -894,6 +903,8 @@ Public Class Form37
             End If
             st = st.Remove(0, 1)
         Next
+        gkakko.Dispose()
+        bkakko.Dispose()
 
     End Sub
 
@@ -909,7 +920,7 @@ Public Class Form37
         Dim gkakko As Graphics = Graphics.FromImage(bkakko)
         a = 0 : b = 0
         For i As Integer = 1 To st.Length
-            If Strings.Left(st, 1) >= "a" And Strings.Left(st, i) <= "z" Then
+            If Strings.Left(st, 1) >= "a" And Strings.Left(st, 1) <= "z" Then
                 g3.DrawString(Strings.Left(st, 1), fonttype3, Brushes.Black, xx + a, yy - 6 + 2)
                 If Strings.Left(st, 1) = "m" Or Strings.Left(st, 1) = "w" Then a += 22 Else a += 15
                 b += 1
@@ -1047,7 +1058,7 @@ Public Class Form37
 
                         For j As Integer = 0 To atama.Length - 1
                             If atama.Substring(j, 1) = "√" Then
-                                g3.DrawString("√", fonttype1, Brushes.Black, jj, yy - 12)
+                                g3.DrawString("√", fonttype1, Brushes.Black, jj + ue, yy - 12)
                                 c2 = jj + 15 + 5
                                 jj += 15 + 2
                                 wri = 6
@@ -1075,6 +1086,14 @@ Public Class Form37
                                 End If
                             End If
                         Next
+                        If wri = 6 Then
+                            kai = jj + 5
+                            If kai > wesi And wesi > 0 Then
+                                g3.DrawLine(pen1b, c2 + ue, yy - 11, wesi + ue, yy - 11)
+                            Else
+                                g3.DrawLine(pen1b, c2 + ue, yy - 11, kai + ue, yy - 11)
+                            End If
+                        End If
 
                         For j As Integer = 0 To shitya.Length - 1
                             If shitya.Substring(j, 1) >= "a" And shitya.Substring(j, 1) <= "z" Then
@@ -1178,6 +1197,8 @@ Public Class Form37
             End If
             st = st.Remove(0, 1)
         Next
+        gkakko.Dispose()
+        bkakko.Dispose()
     End Sub
 
     Private Sub PictureBox1_MouseClick(sender As Object, e As MouseEventArgs) Handles PictureBox1.MouseClick

@@ -130,6 +130,9 @@ Public Class Form42
                 pd.Print()
             End If
         End If
+        psDlg.Dispose()
+        pdDlg.Dispose()
+        pd.Dispose()
     End Sub
 
     Private Sub pd_PrintPage(ByVal sender As Object, ByVal e As Drawing.Printing.PrintPageEventArgs)
@@ -151,6 +154,8 @@ Public Class Form42
 
         g4.DrawString("{", fntc, Brushes.Black, 0, 0)
         g3.DrawImage(img4, xx - 10, yy - 13, 30, bai)
+        g4.Dispose()
+        img4.Dispose()
     End Sub
     Sub gkakko(ByVal xx As Integer, ByVal yy As Integer, ByVal bai As Integer)
         Dim img4 As New Bitmap(30, 60)
@@ -159,6 +164,8 @@ Public Class Form42
 
         g4.DrawString("{", fntc, Brushes.Black, 0, 0)
         g.DrawImage(img4, xx - 10, yy - 13, 30, bai)
+        g4.Dispose()
+        img4.Dispose()
     End Sub
 
 
@@ -286,7 +293,7 @@ Public Class Form42
                 g.DrawString(sd, fonttype1, Brushes.Black, xx + su2 + 3, yy)
                 su2 += sd.Length * 16
                 sc += sd.Length
-                g.DrawArc(pen1b, su2 - sd.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
+                g.DrawArc(pen1b, xx + su2 - sd.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
             ElseIf Strings.Left(st, 1) = "Æ" Then
                 ' ± is built from + with a - drawn 10 px lower.
                 g.DrawString("+", fonttype1, Brushes.Black, xx + su2 + 3, yy - 2)
@@ -367,7 +374,7 @@ Public Class Form42
                             End If
                         End If
                     Next
-                    If sd.IndexOf("√") > 0 Then
+                    If sd.IndexOf("√") >= 0 Then
                         g.DrawLine(pen1b, w + i, yy - 11, w + i + 15 * vn - 7, yy - 11)
                     End If
                     For kk = 0 To sd2.Length - 1
@@ -518,6 +525,8 @@ Public Class Form42
             End If
             st = st.Remove(0, 1)
         Next
+        g4.Dispose()
+        img4.Dispose()
 
     End Sub
     ''' <summary>
@@ -591,7 +600,7 @@ Public Class Form42
             ElseIf Strings.Left(st, 1) = "Ù" Then
                 g4.FillRectangle(Brushes.White, 0, 0, 50, 100)
                 g4.DrawString("}", fontgb, Brushes.Black, -4, 0)
-                g.DrawImage(img4, xx + su2 + 3, yy - 12, 50, 200)
+                g.DrawImage(img4, xx + su2 + 3, yy - 12, 50, 210)
                 su2 += su5 - 5 + 3
                 sc += 1
             ElseIf Strings.Left(st, 1) = "&" Then
@@ -634,7 +643,7 @@ Public Class Form42
                 g.DrawString(sd, fontgb, Brushes.Black, xx + su2 + 3, yy)
                 su2 += sd.Length * 16
                 sc += sd.Length
-                g.DrawArc(pen1b, su2 - sd.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
+                g.DrawArc(pen1b, xx + su2 - sd.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
             ElseIf Strings.Left(st, 1) = "Æ" Then
                 g.DrawString("+", fontgb, Brushes.Black, xx + su2 + 3, yy - 2)
                 g.DrawString("-", fontgb, Brushes.Black, xx + su2 + 3, yy + 8)
@@ -706,7 +715,7 @@ Public Class Form42
                             End If
                         End If
                     Next
-                    If sd.IndexOf("√") > 0 Then
+                    If sd.IndexOf("√") >= 0 Then
                         g.DrawLine(pen1b, w + i, yy - 11 - 2, w + i + su4 * vn - 7, yy - 11 - 2)
                     End If
                     For kk = 0 To sd2.Length - 1
@@ -834,6 +843,8 @@ Public Class Form42
             End If
             st = st.Remove(0, 1)
         Next
+        g4.Dispose()
+        img4.Dispose()
 
     End Sub
     ''' <summary>
@@ -932,7 +943,7 @@ Public Class Form42
                 g3.DrawString(sd, fonttype1, Brushes.Black, xx + su2 + 3, yy)
                 su2 += sd.Length * 16
                 sc += sd.Length
-                g3.DrawArc(pen1b, su2 - sd.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
+                g3.DrawArc(pen1b, xx + su2 - sd.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
             ElseIf Strings.Left(st, 1) = "Æ" Then
                 g3.DrawString("+", fonttype1, Brushes.Black, xx + su2 + 3, yy - 2)
                 g3.DrawString("-", fonttype1, Brushes.Black, xx + su2 + 3, yy + 8)
@@ -977,7 +988,7 @@ Public Class Form42
                     nn = 0
                     For kk = 0 To sd.Length - 1
                         If sd.Substring(kk, 1) = "√" Then
-                            g3.DrawString("√", fonttype1, Brushes.Black, ll, yy - 12)
+                            g3.DrawString("√", fonttype1, Brushes.Black, ll + i, yy - 12)
                             v = ll + 15 + 5
                             ll = ll + 15 + 2
                             rw = 6
@@ -1002,6 +1013,14 @@ Public Class Form42
                             End If
                         End If
                     Next
+                    If rw = 6 Then
+                        mm = ll + 5
+                        If mm > nn And nn > 0 Then
+                            g3.DrawLine(pen1b, v + i, yy - 11, nn + i, yy - 11)
+                        Else
+                            g3.DrawLine(pen1b, v + i, yy - 11, mm + i, yy - 11)
+                        End If
+                    End If
 
                     For kk = 0 To sd2.Length - 1
                         If sd2.Substring(kk, 1) >= "a" And sd2.Substring(kk, 1) <= "z" Then
@@ -1102,6 +1121,8 @@ Public Class Form42
             End If
             st = st.Remove(0, 1)
         Next
+        g4.Dispose()
+        img4.Dispose()
 
     End Sub
 

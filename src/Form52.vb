@@ -51,6 +51,9 @@ Public Class Form52
                 pd.Print()
             End If
         End If
+        prSetDialog.Dispose()
+        prDialog.Dispose()
+        pd.Dispose()
 
     End Sub
     ''' <summary>
@@ -133,6 +136,8 @@ Public Class Form52
         g1.FillRectangle(Brushes.White, 0, 0, 30, 60)
         g1.DrawString("{", fntc, Brushes.Black, 0, 0)
         g3.DrawImage(img1, xx - 10, yy - 13, 30, bai)
+        g1.Dispose()
+        img1.Dispose()
     End Sub
     ''' <summary>
     ''' Same as kakko, but onto the page image g.
@@ -143,6 +148,8 @@ Public Class Form52
         g1.FillRectangle(Brushes.White, 0, 0, 30, 60)
         g1.DrawString("{", fntc, Brushes.Black, 0, 0)
         g.DrawImage(img1, xx - 10, yy - 13, 30, bai)
+        g1.Dispose()
+        img1.Dispose()
     End Sub
     Sub gyou2(ByVal xx As Integer, ByVal yy As Integer, ByVal st As String, ByVal su As Integer)
         Dim w As Integer, m As Integer, b As Integer, i As Integer
@@ -282,7 +289,7 @@ Public Class Form52
                 g.DrawString(r, fonttype1, Brushes.Black, xx + b + 3, yy)
                 b = b + (r.Length * 16)
                 i = i + r.Length
-                g.DrawArc(pen1b, b - r.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
+                g.DrawArc(pen1b, xx + b - r.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
 
             ElseIf Strings.Left(st, 1) = "Æ" Then '+ -
                 ' ± is built from + and - drawn 10 px apart.
@@ -385,7 +392,7 @@ Public Class Form52
                                 End If
                             End If
                         Next i1
-                        If p.IndexOf("√") > 0 Then
+                        If p.IndexOf("√") >= 0 Then
                             g.DrawLine(pen1b, X1 + w, yy - 11, X1 + w + 15 * X2 - 7, yy - 11)
                         End If
                         For i1 = 0 To q.Length - 1 '分母の分析
@@ -563,6 +570,8 @@ Public Class Form52
             st = st.Remove(0, 1)
         Next j
 
+        g2.Dispose()
+        imres.Dispose()
     End Sub
     ''' <summary>
     ''' Same markup and layout as gyou2, for long problem text: fixed smaller bold fonts instead of
@@ -666,7 +675,7 @@ Public Class Form52
             ElseIf Strings.Left(st, 1) = "Ù" Then
                 g2.FillRectangle(Brushes.White, 0, 0, 50, 100)
                 g2.DrawString("}", df, Brushes.Black, -4, 0)
-                g.DrawImage(imres, xx + b + 3, yy - 12, 50, 200)
+                g.DrawImage(imres, xx + b + 3, yy - 12, 50, 210)
                 b = b + dl - 5 + 3
                 i = i + 1
 
@@ -711,7 +720,7 @@ Public Class Form52
                 g.DrawString(r, df, Brushes.Black, xx + b + 3, yy)
                 b = b + (r.Length * 16)
                 i = i + r.Length
-                g.DrawArc(pen1b, b - r.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
+                g.DrawArc(pen1b, xx + b - r.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
 
             ElseIf Strings.Left(st, 1) = "Æ" Then '+ -
                 g.DrawString("+", df, Brushes.Black, xx + b + 3, yy - 2)
@@ -800,7 +809,7 @@ Public Class Form52
                                 End If
                             End If
                         Next i1
-                        If p.IndexOf("√") > 0 Then
+                        If p.IndexOf("√") >= 0 Then
                             g.DrawLine(pen1b, X1 + w, yy - 13, X1 + w + dy * X2 - 7, yy - 13)
                         End If
                         For i1 = 0 To q.Length - 1 '分母の分析
@@ -958,6 +967,8 @@ Public Class Form52
             st = st.Remove(0, 1)
         Next j
 
+        g2.Dispose()
+        imres.Dispose()
     End Sub
 
     ''' <summary>
@@ -982,7 +993,7 @@ Public Class Form52
         i = 0
 
         For j = 1 To st.Length
-            If Strings.Left(st, 1) >= "a" And Strings.Left(st, j) <= "z" Then '変数表示
+            If Strings.Left(st, 1) >= "a" And Strings.Left(st, 1) <= "z" Then '変数表示
                 g3.DrawString(Strings.Left(st, 1), fonttype3, Brushes.Black, xx + b, yy - 6 + 2)
                 If Strings.Left(st, 1) = "m" Or Strings.Left(st, 1) = "w" Then
 
@@ -1068,7 +1079,7 @@ Public Class Form52
                 g3.DrawString(r, fonttype1, Brushes.Black, xx + b + 3, yy)
                 b = b + (r.Length * 16)
                 i = i + r.Length
-                g3.DrawArc(pen1b, b - r.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
+                g3.DrawArc(pen1b, xx + b - r.Length * 8 - 8, yy - 2, 24, 10, 185, 170)
 
             ElseIf Strings.Left(st, 1) = "Æ" Then '+ -
                 g3.DrawString("+", fonttype1, Brushes.Black, xx + b + 3, yy - 2)
@@ -1125,7 +1136,7 @@ Public Class Form52
                         n = 0  '終点のpointer
                         For i1 = 0 To p.Length - 1  'p分子の分析
                             If p.Substring(i1, 1) = "√" Then
-                                g3.DrawString("√", fonttype1, Brushes.Black, x, yy - 12)
+                                g3.DrawString("√", fonttype1, Brushes.Black, x + w, yy - 12)
                                 l = x + 15 + 5
                                 x = x + 15 + 2
                                 k = 6
@@ -1154,6 +1165,14 @@ Public Class Form52
                                 End If
                             End If
                         Next i1
+                        If k = 6 Then
+                            m = x + 5
+                            If m > n And n > 0 Then
+                                g3.DrawLine(pen1b, l + w, yy - 11, n + w, yy - 11)
+                            Else
+                                g3.DrawLine(pen1b, l + w, yy - 11, m + w, yy - 11)
+                            End If
+                        End If
 
                         For i1 = 0 To q.Length - 1 '分母の分析
                             If q.Substring(i1, 1) >= "a" And q.Substring(i1, 1) <= "z" Then
@@ -1283,6 +1302,8 @@ Public Class Form52
             st = st.Remove(0, 1)
         Next j
 
+        g2.Dispose()
+        imres.Dispose()
     End Sub
     ''' <summary>
     ''' Copies the preview image (canvas, 610×908), not the full-size page.

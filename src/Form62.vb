@@ -59,6 +59,9 @@ Public Class Form62
                 pd.Print()
             End If
         End If
+        psDlg.Dispose()
+        dlg.Dispose()
+        pd.Dispose()
     End Sub
     ''' <summary>
     ''' 描画イベントハンドラ
@@ -164,6 +167,8 @@ Public Class Form62
         g.FillRectangle(Brushes.White, 0, 0, 30, 60)
         g.DrawString("{", fntc, Brushes.Black, 0, 0)
         g3.DrawImage(img, xx - 10, yy - 13, 30, bai)
+        g.Dispose()
+        img.Dispose()
     End Sub
     ''' <summary>
     ''' Same brace, drawn onto the problem sheet g. With bai = 150 the 60 px glyph is stretched 2.5
@@ -175,6 +180,8 @@ Public Class Form62
         kg.FillRectangle(Brushes.White, 0, 0, 30, 60)
         kg.DrawString("{", fntc, Brushes.Black, 0, 0)
         g.DrawImage(kimg, xx - 10, yy - 13, 30, bai)
+        kg.Dispose()
+        kimg.Dispose()
     End Sub
 
     ''' <summary>
@@ -353,7 +360,7 @@ Public Class Form62
                                                         g.DrawString(rstr1, fonttype1, Brushes.Black, xx + r + 3, yy)
                                                         r = r + (rstr1.Length * 16)
                                                         r13asai = r13asai + rstr1.Length
-                                                        g.DrawArc(pen1b, r - (rstr1.Length * 8) - 8, yy - 2, 24, 10, 185, 170)
+                                                        g.DrawArc(pen1b, xx + r - (rstr1.Length * 8) - 8, yy - 2, 24, 10, 185, 170)
                                                     Else
                                                         ' Æ is drawn as ± by stacking + over a - placed 10
                                                         ' px lower, and it advances 17 px.
@@ -471,10 +478,9 @@ Public Class Form62
                                                                                                 End If
                                                                                             End If
                                                                                         Next
-                                                                                        ' This overline is drawn only when √ is not the
-                                                                                        ' first numerator character (IndexOf greater than
-                                                                                        ' 0).
-                                                                                        If rstr1.IndexOf("√") > 0 Then
+                                                                                        ' This overline is drawn only when the numerator has
+                                                                                        ' a root sign.
+                                                                                        If rstr1.IndexOf("√") >= 0 Then
                                                                                             g.DrawLine(pen1b, r12 + r5, yy - 11, r12 + r5 + (15 * r13) - 7, yy - 11)
                                                                                         End If
                                                                                         For SUt1 = 0 To rstr2.Length - 1
@@ -688,6 +694,8 @@ Public Class Form62
             End If
             st = st.Remove(0, 1)
         Next
+        kakkog.Dispose()
+        kakkoimg.Dispose()
     End Sub
     ''' <summary>
     ''' Uses the same markup as gyou2, but with its own smaller fonts (18 pt bold Mincho, 18 pt bold
@@ -758,8 +766,8 @@ Public Class Form62
                                     kakkog.FillRectangle(Brushes.White, 0, 0, 50, 100)
                                     kakkog.DrawString("(", kurikosita, Brushes.Black, -7, 0)
 
-                                    ' Opening brackets are stretched to 210 px here, 2.1 times the
-                                    ' buffer height; } uses 200.
+                                    ' Brackets are stretched to 210 px here, 2.1 times the buffer
+                                    ' height.
                                     g.DrawImage(kakkoimg, xx + r + 5, yy - 12, 50, 210)
                                     r = r + memoricakkoloman
                                     r13asai = r13asai + 1
@@ -785,7 +793,7 @@ Public Class Form62
                                                 '(  ( ) { }分数対応
                                                 kakkog.FillRectangle(Brushes.White, 0, 0, 50, 100)
                                                 kakkog.DrawString("}", kurikosita, Brushes.Black, -4, 0)
-                                                g.DrawImage(kakkoimg, xx + r + 3, yy - 12, 50, 200)
+                                                g.DrawImage(kakkoimg, xx + r + 3, yy - 12, 50, 210)
                                                 r = r + memoriueloman - 5 + 3
                                                 r13asai = r13asai + 1
                                             Else
@@ -846,7 +854,7 @@ Public Class Form62
                                                             ' ¢ runs keep the 16 px step rather than memoriuesu.
                                                             r = r + (rstr1.Length * 16)
                                                             r13asai = r13asai + rstr1.Length
-                                                            g.DrawArc(pen1b, r - (rstr1.Length * 8) - 8, yy - 2, 24, 10, 185, 170)
+                                                            g.DrawArc(pen1b, xx + r - (rstr1.Length * 8) - 8, yy - 2, 24, 10, 185, 170)
                                                         Else
                                                             If Strings.Left(st, 1) = "Æ" Then
                                                                 g.DrawString("+", kurikosita, Brushes.Black, xx + r + 3, yy - 2)
@@ -933,9 +941,9 @@ Public Class Form62
                                                                                                 End If
                                                                                             Next
                                                                                             ' The overline spans 13 px per character from the √
-                                                                                            ' onward, minus 7, and is drawn only when √ is not
-                                                                                            ' the first character.
-                                                                                            If rstr1.IndexOf("√") > 0 Then
+                                                                                            ' onward, minus 7, and is drawn only when the
+                                                                                            ' numerator has a root sign.
+                                                                                            If rstr1.IndexOf("√") >= 0 Then
                                                                                                 g.DrawLine(pen1b, r12 + r5, yy - 13, r12 + r5 + (memoriueeisu * r13) - 7, yy - 13)
                                                                                             End If
                                                                                             For SUt1 = 0 To rstr2.Length - 1
@@ -1123,6 +1131,8 @@ Public Class Form62
             End If
             st = st.Remove(0, 1)
         Next
+        kakkog.Dispose()
+        kakkoimg.Dispose()
     End Sub
     ''' <summary>
     ''' A variant of gyou2 that draws onto g3, the 300×600 bitmap, not onto the sheet. It has no Þ/Ý
@@ -1144,7 +1154,7 @@ Public Class Form62
         ' Same loop rule as gyou2: the bound is fixed at the original length and one character
         ' goes per pass.
         For SUT = 1 To st.Length
-            If (Strings.Left(st, 1) >= "a" And Strings.Left(st, SUT) <= "z") Then
+            If (Strings.Left(st, 1) >= "a" And Strings.Left(st, 1) <= "z") Then
                 g3.DrawString(Strings.Left(st, 1), fonttype3, Brushes.Black, xx + r, yy - 6 + 2)
 
                 If Strings.Left(st, 1) = "m" Or Strings.Left(st, 1) = "w" Then
@@ -1247,7 +1257,7 @@ Public Class Form62
                                                 g3.DrawString(rstr1, fonttype1, Brushes.Black, xx + r + 3, yy)
                                                 r = r + (rstr1.Length * 16)
                                                 r13asai = r13asai + rstr1.Length
-                                                g3.DrawArc(pen1b, r - (rstr1.Length * 8) - 8, yy - 2, 24, 10, 185, 170)
+                                                g3.DrawArc(pen1b, xx + r - (rstr1.Length * 8) - 8, yy - 2, 24, 10, 185, 170)
                                             Else
                                                 If Strings.Left(st, 1) = "Æ" Then
                                                     g3.DrawString("+", fonttype1, Brushes.Black, xx + r + 3, yy - 2)
@@ -1299,7 +1309,7 @@ Public Class Form62
                                                                                 For SUt1 = 0 To rstr1.Length - 1
 
                                                                                     If rstr1.Substring(SUt1, 1) = "√" Then
-                                                                                        g3.DrawString("√", fonttype1, Brushes.Black, r6, yy - 12)
+                                                                                        g3.DrawString("√", fonttype1, Brushes.Black, r6 + r5, yy - 12)
                                                                                         r8 = r6 + 15 + 5
                                                                                         r6 = r6 + 15 + 2
                                                                                         r7 = 6
@@ -1330,6 +1340,14 @@ Public Class Form62
                                                                                         End If
                                                                                     End If
                                                                                 Next
+                                                                                If r7 = 6 Then
+                                                                                    r9 = r6 + 5
+                                                                                    If r9 > r10 And r10 > 0 Then
+                                                                                        g3.DrawLine(pen1b, r8 + r5, yy - 11, r10 + r5, yy - 11)
+                                                                                    Else
+                                                                                        g3.DrawLine(pen1b, r8 + r5, yy - 11, r9 + r5, yy - 11)
+                                                                                    End If
+                                                                                End If
                                                                                 For SUt1 = 0 To rstr2.Length - 1
 
                                                                                     If rstr2.Substring(SUt1, 1) >= "a" And rstr2.Substring(SUt1, 1) <= "z" Then
@@ -1466,6 +1484,8 @@ Public Class Form62
             st = st.Remove(0, 1)
 
         Next
+        kakkog.Dispose()
+        kakkoimg.Dispose()
     End Sub
 
     Private Sub PictureBox1_MouseClick(sender As Object, e As MouseEventArgs) Handles PictureBox1.MouseClick
@@ -1538,15 +1558,16 @@ Public Class Form62
             If mondai(i + 20) <> "" And moniti(i + 20) <> 0 Then gyou2(20 + picx, moniti(i + 20) + picy, mondai(i + 20), 20)
             If mondai(i + 30) <> "" And moniti(i + 40) <> 0 Then gyou2(20 + picx, moniti(i + 40) + picy, mondai(i + 30), 20)
 
-            ' A monkotas(i) of exactly one space marks the plain layout, where a long problem text
-            ' is not drawn. Any other value, "" included, draws the text; a long one is wrapped at
-            ' 24 units in gyou3's smaller fonts.
+            ' A monkotas(i) of exactly one space marks the plain layout. Either way a long problem
+            ' text is wrapped at 24 units in gyou3's smaller fonts.
             If monkotas(i) <> " " Then
                 If mondai(i).Length < 230 Then
                     gyou2(20 + picx, moniti(i) + picy, mondai(i), 20)
                 Else
                     gyou3(20 + picx, moniti(i) + picy, mondai(i), 24)
                 End If
+            Else
+                If mondai(i).Length >= 230 Then gyou3(20 + picx, moniti(i) + picy, mondai(i), 24)
             End If
             ' The answer line sits at y 590 in each cell, with the label at x 100.
             gyou2(100 + picx, 590 + picy, "答え．", 18)

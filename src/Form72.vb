@@ -140,6 +140,9 @@ Public Class Form72
                 pd.Print()
             End If
         End If
+        dlg3.Dispose()
+        dlg.Dispose()
+        pd.Dispose()
     End Sub
 
     '用意した画像を印刷
@@ -168,6 +171,8 @@ Public Class Form72
 
         g4.DrawString("{", fntc, Brushes.Black, 0, 0)
         g3.DrawImage(img4, xx - 10, yy - 13, 30, bai)
+        g4.Dispose()
+        img4.Dispose()
     End Sub
     ''' <summary>
     ''' Same brace as kakko, but drawn on the master sheet through g.
@@ -179,6 +184,8 @@ Public Class Form72
 
         g4.DrawString("{", fntc, Brushes.Black, 0, 0)
         g.DrawImage(img4, xx - 10, yy - 13, 30, bai)
+        g4.Dispose()
+        img4.Dispose()
     End Sub
 
     ''' <summary>
@@ -335,7 +342,7 @@ Public Class Form72
                                                         g.DrawString(st1, fonttype1, Brushes.Black, iix + x + 3, iiy)
                                                         x = x + st1.Length * 16
                                                         z = z + st1.Length
-                                                        g.DrawArc(pen1b, x - st1.Length * 8 - 8, iiy - 2, 24, 10, 185, 170)
+                                                        g.DrawArc(pen1b, iix + x - st1.Length * 8 - 8, iiy - 2, 24, 10, 185, 170)
                                                     Else
                                                         ' Stacks "+" 10 px above "-" to form a plus-minus
                                                         ' sign 17 px wide.
@@ -450,11 +457,11 @@ Public Class Form72
                                                                                                 End If
                                                                                             End If
                                                                                         Next
-                                                                                        ' This overline is drawn only when the √ is not the
-                                                                                        ' first numerator character. It starts at w and is
+                                                                                        ' This overline is drawn only when the numerator
+                                                                                        ' holds a √. It starts at w and is
                                                                                         ' 15 px per counted character minus 7 long, so "2√3"
                                                                                         ' gives k = 2 and a 23 px line.
-                                                                                        If st1.IndexOf("√") > 0 Then
+                                                                                        If st1.IndexOf("√") >= 0 Then
                                                                                             g.DrawLine(pen1b, w + ti, iiy - 11, w + ti + 15 * k - 7, iiy - 11)
                                                                                         End If
 
@@ -676,6 +683,8 @@ Public Class Form72
             ' invisible cursor down.
             st = st.Remove(0, 1)
         Next
+        g1.Dispose()
+        img1.Dispose()
     End Sub
     '
     Sub gyou3(xx As Integer, yy As Integer, st As String, su As Integer)
@@ -754,8 +763,8 @@ Public Class Form72
                                 If Strings.Left(st, 1) = "Í" Then
                                     g1.FillRectangle(Brushes.White, 0, 0, 50, 100)
                                     g1.DrawString("(", fntl, Brushes.Black, -7, 0)
-                                    ' "(", ")" and "{" are stretched to 210 px tall here, while
-                                    ' "}" below uses 200. Each tile is opaque white over its whole
+                                    ' "(", ")", "{" and "}" are stretched to 210 px tall here.
+                                    ' Each tile is opaque white over its whole
                                     ' box.
                                     g.DrawImage(img1, iix + x + 5, iiy - 12, 50, 210)
                                     x = x + typepoint1
@@ -778,7 +787,7 @@ Public Class Form72
                                             If Strings.Left(st, 1) = "Ù" Then
                                                 g1.FillRectangle(Brushes.White, 0, 0, 50, 100)
                                                 g1.DrawString("}", fntl, Brushes.Black, -4, 0)
-                                                g.DrawImage(img1, iix + x + 3, iiy - 12, 50, 200)
+                                                g.DrawImage(img1, iix + x + 3, iiy - 12, 50, 210)
                                                 x = x + typekipiuwa - 5 + 3
                                                 z = z + 1
                                             Else
@@ -825,7 +834,7 @@ Public Class Form72
                                                             g.DrawString(st1, fntl, Brushes.Black, iix + x + 3, iiy)
                                                             x = x + st1.Length * 16
                                                             z = z + st1.Length
-                                                            g.DrawArc(pen1b, x - st1.Length * 8 - 8, iiy - 2, 24, 10, 185, 170)
+                                                            g.DrawArc(pen1b, iix + x - st1.Length * 8 - 8, iiy - 2, 24, 10, 185, 170)
                                                         Else
                                                             If Strings.Left(st, 1) = "Æ" Then
                                                                 g.DrawString("+", fntl, Brushes.Black, iix + x + 3, iiy - 2)
@@ -911,7 +920,7 @@ Public Class Form72
                                                                                                     End If
                                                                                                 End If
                                                                                             Next
-                                                                                            If st1.IndexOf("√") > 0 Then
+                                                                                            If st1.IndexOf("√") >= 0 Then
                                                                                                 g.DrawLine(pen1b, w + ti, iiy - 13, w + ti + typekip * k - 7, iiy - 13)
                                                                                             End If
 
@@ -1081,6 +1090,8 @@ Public Class Form72
             ' count runs out.
             st = st.Remove(0, 1)
         Next
+        g1.Dispose()
+        img1.Dispose()
     End Sub
     '
     Sub gyou23(xx As Integer, yy As Integer, st As String, su As Integer)
@@ -1104,7 +1115,7 @@ Public Class Form72
         ' Pass count is fixed at the entry length, as in gyou2, so the padding rules for paired
         ' markers still apply.
         For i = 1 To st.Length
-            If Strings.Left(st, 1) >= "a" And Strings.Left(st, i) <= "z" Then
+            If Strings.Left(st, 1) >= "a" And Strings.Left(st, 1) <= "z" Then
                 g3.DrawString(Strings.Left(st, 1), fonttype3, Brushes.Black, iix + x, iiy - 6 + 2)
                 If Strings.Left(st, 1) = "m" Or Strings.Left(st, 1) = "w" Then
                     x = x + 22
@@ -1189,7 +1200,7 @@ Public Class Form72
                                                 g3.DrawString(st1, fonttype1, Brushes.Black, iix + x + 3, iiy)
                                                 x = x + st1.Length * 16
                                                 z = z + st1.Length
-                                                g3.DrawArc(pen1b, x - st1.Length * 8 - 8, iiy - 2, 24, 10, 185, 170)
+                                                g3.DrawArc(pen1b, iix + x - st1.Length * 8 - 8, iiy - 2, 24, 10, 185, 170)
                                             Else
                                                 If Strings.Left(st, 1) = "Æ" Then
                                                     g3.DrawString("+", fonttype1, Brushes.Black, iix + x + 3, iiy - 2)
@@ -1243,7 +1254,7 @@ Public Class Form72
                                                                                 wwi = 0 '終了位置
                                                                                 For iz = 0 To st1.Length - 1
                                                                                     If st1.Substring(iz, 1) = "√" Then '左から（0、１．．．。）の文字が
-                                                                                        g3.DrawString("√", fonttype1, Brushes.Black, siz, iiy - 12)
+                                                                                        g3.DrawString("√", fonttype1, Brushes.Black, siz + ti, iiy - 12)
                                                                                         wi = siz + 15 + 5
                                                                                         siz = siz + 15 + 2
                                                                                         siz0 = 6
@@ -1273,6 +1284,14 @@ Public Class Form72
                                                                                         End If
                                                                                     End If
                                                                                 Next
+                                                                                If siz0 = 6 Then
+                                                                                    wi0 = siz + 5
+                                                                                    If wi0 > wwi And wwi > 0 Then
+                                                                                        g3.DrawLine(pen1b, wi + ti, iiy - 11, wwi + ti, iiy - 11)
+                                                                                    Else
+                                                                                        g3.DrawLine(pen1b, wi + ti, iiy - 11, wi0 + ti, iiy - 11)
+                                                                                    End If
+                                                                                End If
 
                                                                                 For iz = 0 To st2.Length - 1
                                                                                     If st2.Substring(iz, 1) >= "a" And st2.Substring(iz, 1) <= "z" Then
@@ -1398,6 +1417,8 @@ Public Class Form72
             End If
             st = st.Remove(0, 1)
         Next
+        g.Dispose()
+        img.Dispose()
     End Sub
     'イメージをクリップボードにコピー
     Private Sub PictureBox1_MouseClick(ByVal sender As Object, ByVal e As MouseEventArgs) Handles PictureBox1.MouseClick
@@ -1508,13 +1529,16 @@ Public Class Form72
                 gyou2(20 + xxx, moniti(i + 40) + yyy, mondai(i + 30), 20)
             End If
 
-            ' A single space in monkotas(i) marks the three-row layout, where a long problem text
-            ' is not drawn. Any other value, including an empty string, draws the text.
+            ' A single space in monkotas(i) marks the three-row layout. In both layouts long
+            ' problems use the bold renderer at 24 full-width characters per row.
             If monkotas(i) <> " " Then
                 If mondai(i).Length < 230 Then
                     gyou2(20 + xxx, moniti(i) + yyy, mondai(i), 20)
                 Else
-                    ' Long problems use the bold renderer at 24 full-width characters per row.
+                    gyou3(20 + xxx, moniti(i) + yyy, mondai(i), 24)
+                End If
+            Else
+                If mondai(i).Length >= 230 Then
                     gyou3(20 + xxx, moniti(i) + yyy, mondai(i), 24)
                 End If
             End If

@@ -13,6 +13,8 @@ Public Class TopicTests
         Dim f = FormOf(n, 1)
         f.Show()
         Dim buttons As Button() = {Part(f, "Button1"), Part(f, "Button2"), Part(f, "Button3"), Part(f, "Button4"), Part(f, "Button5"), Part(f, "Button6")}
+        ' The answer button before any problem has been made must not fail.
+        Part(f, "Button7").PerformClick()
         For k = 1 To 6
             buttons(k - 1).PerformClick()
             Assert.Equal(k, f.monnum)

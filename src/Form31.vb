@@ -379,7 +379,7 @@ Public Class Form31
                                                                                             zan3 = 0
                                                                                             For h = 0 To a.Length - 1
                                                                                                 If a.Substring(h, 1) = "√" Then
-                                                                                                    g.DrawString("√", fnt, Brushes.Black, w1 + CType(zan1, Integer), yy - 12)
+                                                                                                    g.DrawString("√", fnt, Brushes.Black, w1 + zan1, yy - 12)
                                                                                                     w2 = w1 + 15 + 5
                                                                                                     w1 = w1 + 15 + 2
                                                                                                     ' zan2 = 6 marks that the numerator holds a root
@@ -391,19 +391,19 @@ Public Class Form31
                                                                                                 Else
 
                                                                                                     If a.Substring(h, 1) = "Æ" Then
-                                                                                                        g.DrawString("+", fnt, Brushes.Black, w1 + CType(zan1, Integer), yy - 14)
-                                                                                                        g.DrawString("-", fnt, Brushes.Black, w1 + CType(zan1, Integer), yy - 4)
+                                                                                                        g.DrawString("+", fnt, Brushes.Black, w1 + zan1, yy - 14)
+                                                                                                        g.DrawString("-", fnt, Brushes.Black, w1 + zan1, yy - 4)
                                                                                                         w1 = w1 + 14
                                                                                                     Else
                                                                                                         If a.Substring(h, 1) = "^" Then
-                                                                                                            g.DrawString("2", fntt, Brushes.Black, w1 + CType(zan1, Integer) + 4, yy - 12)
+                                                                                                            g.DrawString("2", fntt, Brushes.Black, w1 + zan1 + 4, yy - 12)
                                                                                                             w1 = w1 + 10
                                                                                                         Else
 
                                                                                                             If a.Substring(h, 1) >= "a" And a.Substring(h, 1) <= "z" Then
-                                                                                                                g.DrawString(a.Substring(h, 1), fntcc, Brushes.Black, w1 + CType(zan1, Integer), yy - 12 - 5 + 2)
+                                                                                                                g.DrawString(a.Substring(h, 1), fntcc, Brushes.Black, w1 + zan1, yy - 12 - 5 + 2)
                                                                                                             Else
-                                                                                                                g.DrawString(a.Substring(h, 1), fnt, Brushes.Black, w1 + CType(zan1, Integer), yy - 12)
+                                                                                                                g.DrawString(a.Substring(h, 1), fnt, Brushes.Black, w1 + zan1, yy - 12)
                                                                                                             End If
 
                                                                                                             w1 = w1 + 14
@@ -428,7 +428,7 @@ Public Class Form31
                                                                                                 ' The radical bar runs from just after the root sign
                                                                                                 ' over the rest of the numerator, at 15 px per
                                                                                                 ' character, less 7.
-                                                                                                g.DrawLine(pen1b, w3 + CType(zan1, Integer), yy - 11, w3 + CType(zan1, Integer) + 15 * CType(a.Substring(a.IndexOf("√")).Length, Integer) - 7, yy - 11)
+                                                                                                g.DrawLine(pen1b, w3 + zan1, yy - 11, w3 + zan1 + 15 * a.Substring(a.IndexOf("√")).Length - 7, yy - 11)
                                                                                             End If
 
                                                                                             For h = 0 To b.Length - 1
@@ -477,7 +477,7 @@ Public Class Form31
                                                                                             ' character plus 5. For example, "12" gives z = 31,
                                                                                             ' a bar from xx + w + 5 to xx + w + 44, and an
                                                                                             ' advance of 43 px.
-                                                                                            z = CType(b.ToString.Length * 13 + 5, Integer)
+                                                                                            z = b.ToString.Length * 13 + 5
                                                                                             g.DrawLine(pen1b, xx + w + 5, 25 + yy - 12, xx + w + z + 13, 25 + yy - 12)
                                                                                             w = w + z + 7 + 5
                                                                                             x = x + b.ToString.Length + 1
@@ -492,7 +492,7 @@ Public Class Form31
                                                                                             zan3 = 0
                                                                                             For h = 0 To a.Length - 1
                                                                                                 If a.Substring(h, 1) = "√" Then
-                                                                                                    g.DrawString("√", fnt, Brushes.Black, CType(w1, Single), yy - 12)
+                                                                                                    g.DrawString("√", fnt, Brushes.Black, w1, yy - 12)
                                                                                                     w2 = w1 + 15 + 5
                                                                                                     w1 = w1 + 15 + 2
                                                                                                     zan2 = 6
@@ -500,8 +500,8 @@ Public Class Form31
                                                                                                 Else
 
                                                                                                     If a.Substring(h, 1) = "Æ" Then
-                                                                                                        g.DrawString("+", fnt, Brushes.Black, CType(w1, Single), yy - 14)
-                                                                                                        g.DrawString("-", fnt, Brushes.Black, CType(w1, Single), yy - 4)
+                                                                                                        g.DrawString("+", fnt, Brushes.Black, w1, yy - 14)
+                                                                                                        g.DrawString("-", fnt, Brushes.Black, w1, yy - 4)
                                                                                                         w1 = w1 + 14
                                                                                                     Else
                                                                                                         If a.Substring(h, 1) = "^" Then
@@ -509,7 +509,7 @@ Public Class Form31
                                                                                                             w1 = w1 + 10
                                                                                                         Else
                                                                                                             If a.Substring(h, 1) >= "a" And a.Substring(h, 1) <= "z" Then
-                                                                                                                g.DrawString(a.Substring(h, 1), fntcc, Brushes.Black, w1, CType(yy - 12 - 5, Single))
+                                                                                                                g.DrawString(a.Substring(h, 1), fntcc, Brushes.Black, w1, yy - 12 - 5)
                                                                                                             Else
                                                                                                                 g.DrawString(a.Substring(h, 1), fnt, Brushes.Black, w1, yy - 12)
                                                                                                             End If
@@ -548,27 +548,27 @@ Public Class Form31
 
                                                                                             For h = 0 To b.Length - 1
                                                                                                 If b.Substring(h, 1) >= "a" And b.Substring(h, 1) <= "z" Then
-                                                                                                    g.DrawString(b.Substring(h, 1), fntcc, Brushes.Black, xx + w + 5 + CType(zan1 + zan3 + 15 * h, Single), 23 + yy - 12 - 5 + 2)
+                                                                                                    g.DrawString(b.Substring(h, 1), fntcc, Brushes.Black, xx + w + 5 + zan1 + zan3 + 15 * h, 23 + yy - 12 - 5 + 2)
                                                                                                 Else
                                                                                                     If b.Substring(h, 1) = "^" Then
-                                                                                                        g.DrawString("2", fntt, Brushes.Black, xx + w + 5 + CType(zan1 + zan3, Single) + 15 * h, 23 + yy - 12 + 2)
+                                                                                                        g.DrawString("2", fntt, Brushes.Black, xx + w + 5 + zan1 + zan3 + 15 * h, 23 + yy - 12 + 2)
                                                                                                     Else
 
                                                                                                         If b.Substring(h, 1) = "ß" Then
-                                                                                                            g.DrawString("√", fnt, Brushes.Black, xx + w + 5 + CType(zan1 + zan3 + 15 * h, Single), 23 + yy - 8)
+                                                                                                            g.DrawString("√", fnt, Brushes.Black, xx + w + 5 + zan1 + zan3 + 15 * h, 23 + yy - 8)
                                                                                                             boll = True
-                                                                                                            g.DrawLine(pen1b, xx + w + 15 + CType(zan1 + zan3 + 15 * (h + 1), Single), 25 + yy - 9, xx + w + 15 + CType(zan1 + zan3 + 15 * (h + 1) + 10, Single), 25 + yy - 9)
+                                                                                                            g.DrawLine(pen1b, xx + w + 15 + zan1 + zan3 + 15 * (h + 1), 25 + yy - 9, xx + w + 15 + zan1 + zan3 + 15 * (h + 1) + 10, 25 + yy - 9)
                                                                                                         Else
 
                                                                                                             If b.Substring(h, 1) = "á" Then
-                                                                                                                g.DrawString("√", fnt, Brushes.Black, xx + w + 5 + CType(zan1 + zan3 + 15 * h, Single), 23 + yy - 8)
+                                                                                                                g.DrawString("√", fnt, Brushes.Black, xx + w + 5 + zan1 + zan3 + 15 * h, 23 + yy - 8)
                                                                                                                 boll = True
-                                                                                                                g.DrawLine(pen1b, xx + w + 15 + CType(zan1 + zan3 + 15 * (h + 1), Single), 25 + yy - 9, xx + w + 15 + CType(zan1 + zan3 + 15 * (h + 1) + 25, Single), 25 + yy - 9)
+                                                                                                                g.DrawLine(pen1b, xx + w + 15 + zan1 + zan3 + 15 * (h + 1), 25 + yy - 9, xx + w + 15 + zan1 + zan3 + 15 * (h + 1) + 25, 25 + yy - 9)
                                                                                                             Else
                                                                                                                 If boll = False Then
-                                                                                                                    g.DrawString(b.Substring(h, 1), fnt, Brushes.Black, xx + w + 5 + CType(zan1 + zan3 + 15 * h, Single), 23 + yy - 12)
+                                                                                                                    g.DrawString(b.Substring(h, 1), fnt, Brushes.Black, xx + w + 5 + zan1 + zan3 + 15 * h, 23 + yy - 12)
                                                                                                                 Else
-                                                                                                                    g.DrawString(b.Substring(h, 1), fnt, Brushes.Black, xx + w + 5 + CType(zan1 + zan3 + 15 * h, Single), 23 + yy - 8)
+                                                                                                                    g.DrawString(b.Substring(h, 1), fnt, Brushes.Black, xx + w + 5 + zan1 + zan3 + 15 * h, 23 + yy - 8)
                                                                                                                 End If
                                                                                                             End If
 
@@ -839,7 +839,7 @@ Public Class Form31
                                                                                     zan3 = 0
                                                                                     For h = 0 To a.Length - 1
                                                                                         If a.Substring(h, 1) = "√" Then
-                                                                                            g3.DrawString("√", fnt, Brushes.Black, w1 + CType(zan1, Integer), CType(yy - 12, Single))
+                                                                                            g3.DrawString("√", fnt, Brushes.Black, w1 + zan1, yy - 12)
                                                                                             w2 = w1 + 15 + 5
                                                                                             w1 = w1 + 15 + 2
                                                                                             zan2 = 6
@@ -847,18 +847,18 @@ Public Class Form31
                                                                                         Else
 
                                                                                             If a.Substring(h, 1) = "Æ" Then
-                                                                                                g3.DrawString("+", fnt, Brushes.Black, w1 + CType(zan1, Integer), yy - 14)
-                                                                                                g3.DrawString("-", fnt, Brushes.Black, w1 + CType(zan1, Integer), yy - 4)
+                                                                                                g3.DrawString("+", fnt, Brushes.Black, w1 + zan1, yy - 14)
+                                                                                                g3.DrawString("-", fnt, Brushes.Black, w1 + zan1, yy - 4)
                                                                                                 w1 = w1 + 14
                                                                                             Else
                                                                                                 If a.Substring(h, 1) = "^" Then
-                                                                                                    g3.DrawString("2", fntt, Brushes.Black, w1 + CType(zan1 + 4, Integer), yy - 12 + 2)
+                                                                                                    g3.DrawString("2", fntt, Brushes.Black, w1 + zan1 + 4, yy - 12 + 2)
                                                                                                     w1 = w1 + 10
                                                                                                 Else
                                                                                                     If a.Substring(h, 1) >= "a" And a.Substring(h, 1) <= "z" Then
-                                                                                                        g3.DrawString(a.Substring(h, 1), fntcc, Brushes.Black, w1 + CType(zan1, Integer), yy - 12 - 5 + 2)
+                                                                                                        g3.DrawString(a.Substring(h, 1), fntcc, Brushes.Black, w1 + zan1, yy - 12 - 5 + 2)
                                                                                                     Else
-                                                                                                        g3.DrawString(a.Substring(h, 1), fnt, Brushes.Black, w1 + CType(zan1, Integer), yy - 12)
+                                                                                                        g3.DrawString(a.Substring(h, 1), fnt, Brushes.Black, w1 + zan1, yy - 12)
                                                                                                     End If
 
                                                                                                     w1 = w1 + 14
@@ -879,9 +879,9 @@ Public Class Form31
                                                                                     If zan2 = 6 Then
                                                                                         u = w1 + 5
                                                                                         If u > j And j > 0 Then
-                                                                                            g3.DrawLine(pen1b, w2 + CType(zan1, Integer), yy - 11, j + CType(zan1, Integer), yy - 11)
+                                                                                            g3.DrawLine(pen1b, w2 + zan1, yy - 11, j + zan1, yy - 11)
                                                                                         Else
-                                                                                            g3.DrawLine(pen1b, w2 + CType(zan1, Integer), yy - 11, u + CType(zan1, Integer), yy - 11)
+                                                                                            g3.DrawLine(pen1b, w2 + zan1, yy - 11, u + zan1, yy - 11)
                                                                                         End If
                                                                                     End If
 
@@ -900,7 +900,7 @@ Public Class Form31
 
 
                                                                                     Next
-                                                                                    z = CType(b.ToString.Length * 13 + 5, Integer)
+                                                                                    z = b.ToString.Length * 13 + 5
                                                                                     g3.DrawLine(pen1b, xx + w + 5, 25 + yy - 12, xx + w + z + 13, 25 + yy - 12)
                                                                                     w = w + z + 7 + 5
                                                                                     x = x + b.ToString.Length + 1
@@ -915,7 +915,7 @@ Public Class Form31
                                                                                     zan3 = 0
                                                                                     For h = 0 To a.Length - 1
                                                                                         If a.Substring(h, 1) = "√" Then
-                                                                                            g3.DrawString("√", fnt, Brushes.Black, CType(w1, Single), yy - 12)
+                                                                                            g3.DrawString("√", fnt, Brushes.Black, w1, yy - 12)
                                                                                             w2 = w1 + 15 + 5
                                                                                             w1 = w1 + 15 + 2
                                                                                             zan2 = 6
@@ -923,8 +923,8 @@ Public Class Form31
                                                                                         Else
 
                                                                                             If a.Substring(h, 1) = "Æ" Then
-                                                                                                g3.DrawString("+", fnt, Brushes.Black, CType(w1, Single), yy - 14)
-                                                                                                g3.DrawString("-", fnt, Brushes.Black, CType(w1, Single), yy - 4)
+                                                                                                g3.DrawString("+", fnt, Brushes.Black, w1, yy - 14)
+                                                                                                g3.DrawString("-", fnt, Brushes.Black, w1, yy - 4)
                                                                                                 w1 = w1 + 14
                                                                                             Else
                                                                                                 If a.Substring(h, 1) = "^" Then
@@ -932,7 +932,7 @@ Public Class Form31
                                                                                                     w1 = w1 + 10
                                                                                                 Else
                                                                                                     If a.Substring(h, 1) >= "a" And a.Substring(h, 1) <= "z" Then
-                                                                                                        g3.DrawString(a.Substring(h, 1), fntcc, Brushes.Black, w1, CType(yy - 12 - 5 + 2, Single))
+                                                                                                        g3.DrawString(a.Substring(h, 1), fntcc, Brushes.Black, w1, yy - 12 - 5 + 2)
                                                                                                     Else
                                                                                                         g3.DrawString(a.Substring(h, 1), fnt, Brushes.Black, w1, yy - 12)
                                                                                                     End If
@@ -967,12 +967,12 @@ Public Class Form31
 
                                                                                     For h = 0 To b.Length - 1
                                                                                         If b.Substring(h, 1) >= "a" And b.Substring(h, 1) <= "z" Then
-                                                                                            g3.DrawString(b.Substring(h, 1), fntcc, Brushes.Black, xx + w + 5 + CType(zan1 + zan3 + 15 * h, Single), 23 + yy - 12 - 5 + 2)
+                                                                                            g3.DrawString(b.Substring(h, 1), fntcc, Brushes.Black, xx + w + 5 + zan1 + zan3 + 15 * h, 23 + yy - 12 - 5 + 2)
                                                                                         Else
                                                                                             If b.Substring(h, 1) = "^" Then
-                                                                                                g3.DrawString("2", fntt, Brushes.Black, xx + w + 5 + CType(zan1 + zan3, Single) + 15 * h, 23 + yy - 12 + 2)
+                                                                                                g3.DrawString("2", fntt, Brushes.Black, xx + w + 5 + zan1 + zan3 + 15 * h, 23 + yy - 12 + 2)
                                                                                             Else
-                                                                                                g3.DrawString(b.Substring(h, 1), fnt, Brushes.Black, xx + w + 5 + CType(zan1 + zan3 + 15 * h, Single), 23 + yy - 12)
+                                                                                                g3.DrawString(b.Substring(h, 1), fnt, Brushes.Black, xx + w + 5 + zan1 + zan3 + 15 * h, 23 + yy - 12)
                                                                                             End If
 
                                                                                         End If
@@ -2038,7 +2038,7 @@ Public Class Form31
     ''' <summary>
     ''' Closing this form also closes the two set forms opened by Button8.
     ''' </summary>
-    Private Sub Form11_Closed(sender As Object, e As EventArgs) Handles Me.Closed
+    Private Sub Form31_Closed(sender As Object, e As EventArgs) Handles Me.Closed
         Form32.Close()
         Form33.Close()
     End Sub

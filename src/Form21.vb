@@ -1661,7 +1661,7 @@ Public Class Form21
     ''' <summary>
     ''' Closes the windows opened by Button8 together with this form.
     ''' </summary>
-    Private Sub Form11_Closed(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Closed
+    Private Sub Form21_Closed(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Closed
         Form22.Close()
         Form23.Close()
     End Sub

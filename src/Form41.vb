@@ -1988,7 +1988,7 @@ MessageBoxIcon.Information)
     ''' <summary>
     ''' Closes the two windows that Button8 opens when this form closes.
     ''' </summary>
-    Private Sub Form11_Closed(sender As Object, e As EventArgs) Handles MyBase.Closed
+    Private Sub Form41_Closed(sender As Object, e As EventArgs) Handles MyBase.Closed
 
         Form42.Close()
         Form43.Close()

@@ -2301,7 +2301,7 @@ Public Class Form51
     ''' <summary>
     ''' Closes the companion forms along with this one.
     ''' </summary>
-    Private Sub Form11_Closed(sender As Object, e As EventArgs) Handles MyBase.Closed
+    Private Sub Form51_Closed(sender As Object, e As EventArgs) Handles MyBase.Closed
         Form52.Close()
         Form53.Close()
     End Sub

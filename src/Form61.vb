@@ -2054,7 +2054,7 @@ Public Class Form61
     ''' <summary>
     ''' Closes both print windows together with this form.
     ''' </summary>
-    Private Sub Form11_Closed(sender As Object, e As EventArgs) Handles MyBase.Closed
+    Private Sub Form61_Closed(sender As Object, e As EventArgs) Handles MyBase.Closed
         Form62.Close()
         Form63.Close()
     End Sub

@@ -1599,7 +1599,7 @@ Public Class Form71
     ''' <summary>
     ''' Closing this form also closes the two print forms it opened.
     ''' </summary>
-    Private Sub Form11_Closed(sender As Object, e As EventArgs) Handles MyBase.Closed
+    Private Sub Form71_Closed(sender As Object, e As EventArgs) Handles MyBase.Closed
         Form72.Close()
         Form73.Close()
     End Sub

@@ -1512,7 +1512,7 @@ Public Class Form72
                 gkakko(200 + xxx, 10 + yyy, 150)
             End If
             ' Problem text shorter than 230 characters is drawn here with gyou2 at 20 full-width
-            ' characters per row. Longer text is drawn only by the gyou3 call in the branch
+            ' characters per row. Longer text is drawn only by the gyou3 calls in the branches
             ' below.
             If mondai(i).Length < 230 Then
                 gyou2(20 + xxx, moniti(i) + yyy, mondai(i), 20)
